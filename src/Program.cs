@@ -325,7 +325,7 @@ static class WindowsZone
             Task.WaitAny(sender, receiver);
         } finally {
             local.Close(); Close(socket); Close(request); Close(connection); Close(session);
-            if (sender != null && receiver != null) { try { Task.WaitAll(sender, receiver, 1500); } catch (AggregateException) {} }
+            if (sender != null && receiver != null) { try { Task.WaitAll(new[] { sender, receiver }, 1500); } catch (AggregateException) {} }
         }
     }
 }
