@@ -218,7 +218,7 @@ namespace WindowsFormsApp1
                         string keyHash = this.AesEnc(kid, fileHash);
 
 
-                        string[] filenameSplit = filepathFilename.Split('\\');
+                        string[] filenameSplit = filepathFilename.Split('\\', '/');
                         string filename = filenameSplit[filenameSplit.Length - 1];
                         string keyfilepath = filepathFilename.Replace(filename, keyHash + ".key");
                         Console.WriteLine(keyfilepath);
