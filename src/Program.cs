@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Collections.Specialized;
+using System.Configuration;
 using System.Diagnostics;
 using System.Drawing;
 using System.Globalization;
@@ -335,6 +336,6 @@ static class PublicSettings
     internal const int AuthPort = 18775;
     internal const int RealmPort = 3006;
     internal const int WorldPort = 3001;
-    internal static readonly Uri Endpoint = new Uri("https://game-service.example");
+    internal static readonly Uri Endpoint = new Uri(ConfigurationManager.AppSettings["Endpoint"] ?? "https://game-service.example");
     internal static readonly IPAddress LocalAddress = IPAddress.Loopback;
 }
