@@ -457,7 +457,7 @@ namespace WinPlayWPF
         internal static string LICENPATH = "";
         internal static System.Random rand = new Random();
         internal static bool IgnoreFailureOfTerminateProcess = false;
-        internal static bool ALLOWVLC = false; // no VLC here: MediaElement plays from the HTTP server that useWMP starts
+        internal static bool ALLOWVLC = false; // this build has no outside player: MediaElement plays from the HTTP server that useWMP starts
         internal static bool HIDE_HELP = false;
         internal static string VIDEXTENSION = "ehb";
         internal static bool ALLOW_AD = false;
