@@ -163,7 +163,7 @@ namespace PLayer
             if (
                 e.Request.Uri.EndsWith("/login", StringComparison.OrdinalIgnoreCase) ||
                 e.Request.Uri.EndsWith("/register", StringComparison.OrdinalIgnoreCase) ||
-                e.Request.Uri.Contains("/select-tenants", StringComparison.OrdinalIgnoreCase)
+                e.Request.Uri.IndexOf("/select-tenants", StringComparison.OrdinalIgnoreCase) >= 0
                 ||
                 e.Request.Uri.EndsWith("/api/verify-platform", StringComparison.OrdinalIgnoreCase))
             {
