@@ -66,4 +66,15 @@ namespace DalviVo.Models
         public int Group { get; set; }
         public RectangleInfo Info { get; set; }
     }
+    /// <summary>
+    /// A rectangle of the question's picture; a default one (all zero) marks an empty answer slot.
+    /// </summary>
+    [Serializable]
+    public class RectangleInfo
+    {
+        public int X { get; set; }
+        public int Y { get; set; }
+        public int Width { get; set; }
+        public int Height { get; set; }
+    }
 }

@@ -1,4 +1,4 @@
-namespace player.Properties {
+namespace Player.Properties {
     
     
     [global::System.Runtime.CompilerServices.CompilerGeneratedAttribute()]

@@ -1,0 +1,166 @@
+using System;
+using System.Collections.Generic;
+using System.Drawing;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Windows.Forms;
+using DalviVo.Models;
+using Xunit;
+
+namespace Tests
+{
+    public class CatchGameTests
+    {
+        static readonly Type[] Levels = { typeof(Player.Easygame), typeof(Player.Normalgame), typeof(Player.Hardgame) };
+
+        static Control Find(Form form, string name) => form.Controls.Find(name, true)[0];
+
+        static object Field(object target, string name) =>
+            target.GetType().GetField(name, BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance).GetValue(target);
+
+        static Timer Timer(Form game, string name) => (Timer)Field(game, name);
+
+        static void Tick(Form game, string timer) => Messages.Call(Timer(game, timer), "OnTick", EventArgs.Empty);
+
+        static void Key(Form game, Keys key) => Messages.Call(game, "OnKeyDown", new KeyEventArgs(key));
+
+        static Form Level(Type type)
+        {
+            var game = (Form)Activator.CreateInstance(type);
+            type.GetField("speed").SetValue(game, 4);
+            type.GetField("p").SetValue(game, true);
+            game.Show();
+            return game;
+        }
+
+        [Fact]
+        public void TheStartWindowOpensEachLevelForOneOrTwoPlayers()
+        {
+            foreach (bool two in new[] { false, true })
+                foreach (string level in new[] { "Easy", "Normal", "Hard" })
+                    using (var start = new Player.Form1())
+                    {
+                        start.Show();
+                        ((RadioButton)Find(start, two ? "twoPlayers" : "onePlayer")).Checked = true;
+                        ((Button)Find(start, level)).PerformClick();
+                        using (Form game = Application.OpenForms.Cast<Form>().Single(f => f.Text == level))
+                        {
+                            Control hero2 = Find(game, "hero2");
+                            Assert.Equal(two, hero2.Visible);
+                            int y = hero2.Top;
+                            Key(game, Keys.W);
+                            Assert.Equal(two, Timer(game, "Up1").Enabled);
+                            if (two) Tick(game, "Up1");
+                            Assert.Equal(two ? y - 4 : y, hero2.Top);
+                        }
+                    }
+        }
+
+        [Fact]
+        public void ArrowKeysMoveTheHeroWithinTheFieldAndACatchMovesTheGoblin()
+        {
+            foreach (Type type in Levels)
+                using (Form game = Level(type))
+                {
+                    Control hero = Find(game, "hero"), monster = Find(game, "monster");
+                    Key(game, Keys.Right);
+                    Assert.True(Timer(game, "timer1").Enabled);
+                    Assert.True(Timer(game, "Right").Enabled);
+                    hero.Location = new Point(470, 100);
+                    for (int i = 0; i < 4; i++) Tick(game, "Right");
+                    Assert.Equal(new Point(478, 100), hero.Location);
+                    monster.Location = hero.Location;
+                    Tick(game, "check");
+                    Assert.Equal("捕捉哥布林:1隻", Find(game, "Catch").Text);
+                    Assert.NotEqual(new Point(478, 100), monster.Location);
+                    if (type == typeof(Player.Easygame)) continue;
+                    Point before = monster.Location;
+                    Tick(game, "delay");
+                    Assert.NotEqual(before, monster.Location);
+                }
+        }
+
+        static string Finish(Type type, int min, int sec)
+        {
+            using (Form game = Level(type))
+            {
+                type.GetField("monstercaught").SetValue(game, 49);
+                Key(game, Keys.Left);
+                Find(game, "monster").Location = Find(game, "hero").Location;
+                Tick(game, "check");
+                Assert.True(Find(game, "Save").Visible);
+                Assert.False(Timer(game, "timer1").Enabled);
+                type.GetField("min").SetValue(game, min);
+                type.GetField("sec").SetValue(game, sec);
+                return Assert.Single(Messages.Answer(() => ((Button)Find(game, "Save")).PerformClick()));
+            }
+        }
+
+        [Fact]
+        public void FiftyCatchesEndTheRoundAndSaveKeepsOnlyAFasterTime()
+        {
+            string folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName;
+            string was = Environment.CurrentDirectory;
+            Environment.CurrentDirectory = folder;
+            try
+            {
+                foreach (Type type in Levels)
+                {
+                    string record = type.Name.Replace("game", "").ToLower() + "highScore.txt";
+                    Assert.StartsWith("你打破了", Finish(type, 1, 5));
+                    Assert.Equal("65", File.ReadAllText(record));
+                    string slower = Finish(type, 1, 10);
+                    Assert.StartsWith("未打破", slower);
+                    Assert.Contains("1分5秒", slower);
+                    Assert.Equal("65", File.ReadAllText(record));
+                }
+            }
+            finally
+            {
+                Environment.CurrentDirectory = was;
+                Directory.Delete(folder, true);
+            }
+        }
+
+        [Fact]
+        public void APieceGoesOnlyToATargetOfItsGroupAndResetAndOkWork()
+        {
+            var image = new Bitmap(200, 40);
+            using (Graphics g = Graphics.FromImage(image))
+            {
+                g.Clear(Color.White);
+                g.FillRectangle(Brushes.Red, 0, 0, 20, 20);
+            }
+            Func<int, int, int, RecInfo> area = (group, x, y) =>
+                new RecInfo { Group = group, Info = new RectangleInfo { X = x, Y = y, Width = 20, Height = 20 } };
+            List<RectangleInfo> saved = null;
+            using (var form = new Player.frmSelectAndPlace(1, "SingleInstance", image,
+                new List<RecInfo> { area(1, 0, 0), area(2, 30, 0) }, new List<RecInfo> { area(1, 100, 0), area(2, 130, 0) },
+                null, answers => saved = answers))
+            {
+                form.Show();
+                var box = (PictureBox)Find(form, "pictureBox1");
+                Action<string, int> mouse = (e, x) => Messages.Call(box, e, new MouseEventArgs(MouseButtons.Left, 1, x, 5, 0));
+                Func<int, Color> pixel = x => ((Bitmap)box.Image).GetPixel(x, 5);
+                mouse("OnMouseDown", 5);
+                mouse("OnMouseMove", 135);
+                mouse("OnMouseUp", 135);
+                Assert.Equal(Color.White.ToArgb(), pixel(135).ToArgb());
+                mouse("OnMouseMove", 105);
+                mouse("OnMouseUp", 105);
+                Assert.Equal(Color.Red.ToArgb(), pixel(105).ToArgb());
+                Assert.Equal(Color.White.ToArgb(), pixel(5).ToArgb());
+                ((Button)Find(form, "btnReset")).PerformClick();
+                Assert.Same(image, box.Image);
+                Assert.Empty((List<RectangleInfo>)Field(form, "listAnswer"));
+                mouse("OnMouseDown", 5);
+                mouse("OnMouseMove", 105);
+                mouse("OnMouseUp", 105);
+                ((Button)Find(form, "button2")).PerformClick();
+                RectangleInfo answer = Assert.Single(saved);
+                Assert.Equal(new[] { 0, 0, 20, 20 }, new[] { answer.X, answer.Y, answer.Width, answer.Height });
+            }
+        }
+    }
+}
