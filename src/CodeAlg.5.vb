@@ -65,6 +65,28 @@ Partial Module CodeAlg
         ss.Zavershit()
     End Sub
 
+    Public Sub EXPLORER0FILE0_Changedvalue(ByVal sender As Object, ByVal e As System.EventArgs) Handles EXPLORER0FILE0.ChangedValue
+        If RunProj.isINITIALIZATED Then Exit Sub
+        Dim ss As New PropertysSobyt(EXPLORER0FILE0.MyObj, e, Nothing, "Changed value")
+
+        ' A picture is shown in Image1, any other file in Web browser1.
+        If IsPicture(RunProj.GetObjFromUniqName("EXPLORER.FILE").Props.Value) Then
+            RunProj.GetObjFromUniqName("EXPLORER.Image1").Props.ImageLocation = Put(RunProj.GetObjFromUniqName("EXPLORER.FILE").Props.Value)
+            RunProj.GetObjFromUniqName("EXPLORER.Image1").Props.Visible = True
+            RunProj.GetObjFromUniqName("EXPLORER.Web browser1").Props.Visible = False
+        Else
+            RunProj.GetObjFromUniqName("EXPLORER.Web browser1").Props.Navigate(IO.Path.GetFullPath(Put(RunProj.GetObjFromUniqName("EXPLORER.FILE").Props.Value)))
+            RunProj.GetObjFromUniqName("EXPLORER.Web browser1").Props.Visible = True
+            RunProj.GetObjFromUniqName("EXPLORER.Image1").Props.Visible = False
+        End If
+
+        ss.Zavershit()
+    End Sub
+
+    Private Function IsPicture(ByVal path As Object) As Boolean
+        Return Array.IndexOf({".BMP", ".GIF", ".ICO", ".JPEG", ".JPG", ".PNG"}, UCase(IO.Path.GetExtension(Convert.ToString(path)))) >= 0
+    End Function
+
     Private Function IsAccountName(ByVal name As Object) As Boolean
         Dim s As String = Convert.ToString(name)
         If s Is Nothing Then Return True

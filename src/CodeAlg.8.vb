@@ -22,4 +22,20 @@ Partial Module CodeAlg
         End If
         EventInfo.Zavershit()
     End Sub
+
+    Public Sub STORE0Table10_Celldoubleclick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles STORE0Table10.CellDoubleClick
+        If RunProj.isINITIALIZATED Then Exit Sub
+        Dim EventInfo As New PropertysSobyt(STORE0Table10.MyObj, e, Nothing, "Cell double click")
+        ' The purchase mirrors the sale above: the player's money pays the store for the selected
+        ' row, which moves from the store's table to the inventory's.
+        If returnBoolean(toDouble(RunProj.GetObjFromUniqName("EXPLORER.MONEY").Props.Value) >= toDouble(RunProj.GetObjFromUniqName("STORE.Table1").Props.Itemvalue(RunProj.GetObjFromUniqName("STORE.Table1").Props.Selectedrows, 1))) Then
+            RunProj.GetObjFromUniqName("EXPLORER.MONEY").Props.Value = toDouble(RunProj.GetObjFromUniqName("EXPLORER.MONEY").Props.Value) - toDouble(RunProj.GetObjFromUniqName("STORE.Table1").Props.Itemvalue(RunProj.GetObjFromUniqName("STORE.Table1").Props.Selectedrows, 1))
+            RunProj.GetObjFromUniqName("STORE.MONEY").Props.Value = toDouble(RunProj.GetObjFromUniqName("STORE.MONEY").Props.Value) + toDouble(RunProj.GetObjFromUniqName("STORE.Table1").Props.Itemvalue(RunProj.GetObjFromUniqName("STORE.Table1").Props.Selectedrows, 1))
+            RunProj.GetObjFromUniqName("INVENTORY.Table1").Props.Rowsadd(RunProj.GetObjFromUniqName("STORE.Table1").Props.Itemvalue(RunProj.GetObjFromUniqName("STORE.Table1").Props.Selectedrows, 0), RunProj.GetObjFromUniqName("STORE.Table1").Props.Itemvalue(RunProj.GetObjFromUniqName("STORE.Table1").Props.Selectedrows, 1), RunProj.GetObjFromUniqName("_Useful objects._Files and paths").Props.Openfile("Config\addToInventory.ini", "ascii"))
+            RunProj.GetObjFromUniqName("STORE.Table1").Props.Rowsremove(RunProj.GetObjFromUniqName("STORE.Table1").Props.Selectedrows)
+        Else
+            RunProj.GetObjFromUniqName("_Useful objects._Show messange").Props.Showmessage("Insufficient funds", "ok", "critical", "Error")
+        End If
+        EventInfo.Zavershit()
+    End Sub
 End Module
