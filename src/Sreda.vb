@@ -109,6 +109,13 @@ Public Class runTl
         SelectionMode = DataGridViewSelectionMode.FullRowSelect
     End Sub
 
+    ''' <summary>A click focuses the table, as on .NET, so that its keys reach it; Mono's leaves
+    ''' the focus where it was.</summary>
+    Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
+        Focus()
+        MyBase.OnMouseDown(e)
+    End Sub
+
     Public Sub Opentable(ByVal fail As String)
         Rows.Clear()
         If Not IO.File.Exists(Put(fail)) Then Exit Sub
