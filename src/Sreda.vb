@@ -1,6 +1,7 @@
 ' The run-time layer of the Explorer program: the objects its windows are built from, the useful
 ' objects, the running project and the helpers its handlers call. Every object's Props is the
 ' object itself, read late-bound; paths are relative to the working folder, with backslashes.
+' The media and audio objects (runMd, runA) are blank stand-ins: no media player control is here.
 
 ''' <summary>A window.</summary>
 Public Class runF
@@ -77,7 +78,6 @@ Public Class runB : Inherits Button : End Class
 Public Class runPb : Inherits PictureBox : End Class
 Public Class runL : Inherits ListBox : End Class
 
-''' <summary>Media and audio: blank stand-ins, as no media player control is to be had here.</summary>
 Public Class runMd : Inherits Panel : End Class
 Public Class runA : Inherits Panel : End Class
 
@@ -172,8 +172,8 @@ Public Class PoleznieObj
         Return If(IO.File.Exists(Put(fail)), "Yes", "No")
     End Function
 
-    Public Function Existpath(ByVal fail As String) As String
-        Return If(IO.Directory.Exists(Put(fail)), "Yes", "No")
+    Public Function Existpath(ByVal papka As String) As String
+        Return If(IO.Directory.Exists(Put(papka)), "Yes", "No")
     End Function
 
     ''' <summary>The file's text, empty when there is no such file.</summary>
@@ -265,13 +265,10 @@ Partial Module CodeAlg
         Return Convert.ToString(fail).Replace("\"c, IO.Path.DirectorySeparatorChar)
     End Function
 
-    ''' <summary>The UI word for a Russian one; another text comes back as it is.</summary>
+    ''' <summary>The UI word for a Russian one; another text comes back as it is. The callers' four
+    ''' flags change nothing here.</summary>
     Public Function trans(ByVal slovo As String, ByVal ParamArray flagi() As Boolean) As String
-        Select Case slovo
-            Case "Да" : Return "Yes"
-            Case "Нет" : Return "No"
-            Case Else : Return slovo
-        End Select
+        Return If(slovo = "Да", "Yes", slovo)
     End Function
 
     Public Function DaOrNet(ByVal tekst As Object) As Boolean
