@@ -14,8 +14,6 @@ namespace Tests
     {
         static readonly Type[] Levels = { typeof(Player.Easygame), typeof(Player.Normalgame), typeof(Player.Hardgame) };
 
-        static Control Find(Form form, string name) => form.Controls.Find(name, true)[0];
-
         static object Field(object target, string name) =>
             target.GetType().GetField(name, BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance).GetValue(target);
 
@@ -42,11 +40,11 @@ namespace Tests
                     using (var start = new Player.Form1())
                     {
                         start.Show();
-                        ((RadioButton)Find(start, two ? "twoPlayers" : "onePlayer")).Checked = true;
-                        ((Button)Find(start, level)).PerformClick();
+                        ((RadioButton)Messages.Find(start, two ? "twoPlayers" : "onePlayer")).Checked = true;
+                        ((Button)Messages.Find(start, level)).PerformClick();
                         using (Form game = Application.OpenForms.Cast<Form>().Single(f => f.Text == level))
                         {
-                            Control hero2 = Find(game, "hero2");
+                            Control hero2 = Messages.Find(game, "hero2");
                             Assert.Equal(two, hero2.Visible);
                             int y = hero2.Top;
                             Key(game, Keys.W);
@@ -63,7 +61,7 @@ namespace Tests
             foreach (Type type in Levels)
                 using (Form game = Level(type))
                 {
-                    Control hero = Find(game, "hero"), monster = Find(game, "monster");
+                    Control hero = Messages.Find(game, "hero"), monster = Messages.Find(game, "monster");
                     Key(game, Keys.Right);
                     Assert.True(Timer(game, "timer1").Enabled);
                     Assert.True(Timer(game, "Right").Enabled);
@@ -72,7 +70,7 @@ namespace Tests
                     Assert.Equal(new Point(478, 100), hero.Location);
                     monster.Location = hero.Location;
                     Tick(game, "check");
-                    Assert.Equal("捕捉哥布林:1隻", Find(game, "Catch").Text);
+                    Assert.Equal("捕捉哥布林:1隻", Messages.Find(game, "Catch").Text);
                     Assert.NotEqual(new Point(478, 100), monster.Location);
                     if (type == typeof(Player.Easygame)) continue;
                     Point before = monster.Location;
@@ -87,13 +85,13 @@ namespace Tests
             {
                 type.GetField("monstercaught").SetValue(game, 49);
                 Key(game, Keys.Left);
-                Find(game, "monster").Location = Find(game, "hero").Location;
+                Messages.Find(game, "monster").Location = Messages.Find(game, "hero").Location;
                 Tick(game, "check");
-                Assert.True(Find(game, "Save").Visible);
+                Assert.True(Messages.Find(game, "Save").Visible);
                 Assert.False(Timer(game, "timer1").Enabled);
                 type.GetField("min").SetValue(game, min);
                 type.GetField("sec").SetValue(game, sec);
-                return Assert.Single(Messages.Answer(() => ((Button)Find(game, "Save")).PerformClick()));
+                return Assert.Single(Messages.Answer(() => ((Button)Messages.Find(game, "Save")).PerformClick()));
             }
         }
 
@@ -140,7 +138,7 @@ namespace Tests
                 null, answers => saved = answers))
             {
                 form.Show();
-                var box = (PictureBox)Find(form, "pictureBox1");
+                var box = (PictureBox)Messages.Find(form, "pictureBox1");
                 Action<string, int> mouse = (e, x) => Messages.Call(box, e, new MouseEventArgs(MouseButtons.Left, 1, x, 5, 0));
                 Func<int, Color> pixel = x => ((Bitmap)box.Image).GetPixel(x, 5);
                 mouse("OnMouseDown", 5);
@@ -151,13 +149,13 @@ namespace Tests
                 mouse("OnMouseUp", 105);
                 Assert.Equal(Color.Red.ToArgb(), pixel(105).ToArgb());
                 Assert.Equal(Color.White.ToArgb(), pixel(5).ToArgb());
-                ((Button)Find(form, "btnReset")).PerformClick();
+                ((Button)Messages.Find(form, "btnReset")).PerformClick();
                 Assert.Same(image, box.Image);
                 Assert.Empty((List<RectangleInfo>)Field(form, "listAnswer"));
                 mouse("OnMouseDown", 5);
                 mouse("OnMouseMove", 105);
                 mouse("OnMouseUp", 105);
-                ((Button)Find(form, "button2")).PerformClick();
+                ((Button)Messages.Find(form, "button2")).PerformClick();
                 RectangleInfo answer = Assert.Single(saved);
                 Assert.Equal(new[] { 0, 0, 20, 20 }, new[] { answer.X, answer.Y, answer.Width, answer.Height });
             }

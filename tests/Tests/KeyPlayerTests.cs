@@ -9,13 +9,11 @@ namespace Tests
 {
     public class KeyPlayerTests
     {
-        static Control Find(Form form, string name) => form.Controls.Find(name, true)[0];
-
         static System.Collections.Generic.List<string> Drop(Form form, params string[] files)
         {
             var data = new DataObject(DataFormats.FileDrop, files);
             var e = new DragEventArgs(data, 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy);
-            return Messages.Answer(() => Messages.Call(Find(form, "fileDropBox"), "OnDragDrop", e));
+            return Messages.Answer(() => Messages.Call(Messages.Find(form, "fileDropBox"), "OnDragDrop", e));
         }
 
         // An .mp4 whose first bytes hold the common-encryption box with the given key id.
@@ -35,9 +33,9 @@ namespace Tests
             using (var form = new WindowsFormsApp1.Form1())
             {
                 form.Show();
-                Assert.True(Find(form, "fileDropBox").Visible);
-                Assert.True(Find(form, "fileDropBox").AllowDrop);
-                Assert.True(Find(form, "button1").Visible);
+                Assert.True(Messages.Find(form, "fileDropBox").Visible);
+                Assert.True(Messages.Find(form, "fileDropBox").AllowDrop);
+                Assert.True(Messages.Find(form, "button1").Visible);
                 string text = Path.GetTempFileName();
                 Assert.Equal(new[] { "指定出来るファイル数はMP4です。" }, Drop(form, text));
                 Assert.Equal(new[] { "指定出来るファイル数は一つです。" }, Drop(form, text, text));
@@ -79,7 +77,7 @@ namespace Tests
             {
                 form.Show();
                 Assert.StartsWith("キーファイルが存在しません。", Drop(form, EncryptedVideo(RandomKid("00000000"))).Single());
-                Assert.True(Find(form, "fileDropBox").Visible);
+                Assert.True(Messages.Find(form, "fileDropBox").Visible);
             }
         }
 
@@ -90,14 +88,14 @@ namespace Tests
             {
                 form.Show();
                 Assert.Empty(Drop(form, EncryptedVideo(RandomKid("1"))));
-                Assert.False(Find(form, "fileDropBox").Visible);
-                Find(form, "textBox_userId").Text = "user";
-                Find(form, "textBox_password").Text = "password";
-                ((Button)Find(form, "clearButton")).PerformClick();
-                Assert.Equal("", Find(form, "textBox_userId").Text);
-                Assert.Equal("", Find(form, "textBox_password").Text);
-                Assert.Equal(new[] { "正常に認証出来ませんでした。" }, Messages.Answer(((Button)Find(form, "sousinButton")).PerformClick));
-                Assert.True(Find(form, "textBox_password").Visible);
+                Assert.False(Messages.Find(form, "fileDropBox").Visible);
+                Messages.Find(form, "textBox_userId").Text = "user";
+                Messages.Find(form, "textBox_password").Text = "password";
+                ((Button)Messages.Find(form, "clearButton")).PerformClick();
+                Assert.Equal("", Messages.Find(form, "textBox_userId").Text);
+                Assert.Equal("", Messages.Find(form, "textBox_password").Text);
+                Assert.Equal(new[] { "正常に認証出来ませんでした。" }, Messages.Answer(((Button)Messages.Find(form, "sousinButton")).PerformClick));
+                Assert.True(Messages.Find(form, "textBox_password").Visible);
             }
         }
 

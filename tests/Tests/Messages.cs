@@ -27,6 +27,9 @@ namespace Tests
             return texts;
         }
 
+        // The control of that name anywhere in the form.
+        public static Control Find(Form form, string name) => form.Controls.Find(name, true)[0];
+
         public static object Call(object target, string method, params object[] args)
         {
             Type type = target as Type ?? target.GetType();
