@@ -92,16 +92,20 @@ Public Class ExplorerTests
 
     <Fact>
     Public Sub BrowseAndOpenShowAPictureInImage1AndAnotherFileInTheBrowser()
+        ' The picture stands outside the folder the dialog opens in: Mono's dialog makes thumbnails
+        ' of the pictures it lists on a thread of its own, and an answer given before that thread
+        ' ends can deadlock it.
+        IO.Directory.CreateDirectory("pictures")
         Using picture As New Drawing.Bitmap(4, 4)
-            picture.Save("picture.png")
+            picture.Save("pictures/picture.png")
         End Using
         Write("notes.txt", "notes")
         Dim answer As New Timer With {.Interval = 100}
-        AddHandler answer.Tick, Sub() AnswerOpenDialog(IO.Path.GetFullPath("picture.png"))
+        AddHandler answer.Tick, Sub() AnswerOpenDialog(IO.Path.GetFullPath("pictures/picture.png"))
         answer.Start()
         EXPLORER0Button10.PerformClick()
         answer.Dispose()
-        Assert.Equal(IO.Path.GetFullPath("picture.png"), EXPLORER0Text20.Text)
+        Assert.Equal(IO.Path.GetFullPath("pictures/picture.png"), EXPLORER0Text20.Text)
         Assert.True(EXPLORER0Image10.Visible)
         Assert.False(EXPLORER0Web_browser10.Visible)
         EXPLORER0Text20.Text = "notes.txt"
