@@ -29,9 +29,10 @@ Partial Module CodeAlg
 			e.Cancel = True
 		ElseIf UCase(EXPLORER0EXPLORER0.Props.MainForm) = UCase(trans("Да", False, False, False, False)) Or proj.isCLOSING Then
 			' Reached when MainForm matches, ignoring case, the text trans returns for "Да", or
-			' when isCLOSING is already set. Hiding first takes the window off screen while Exit
-			' closes the rest, and e.Cancel stays False so this close proceeds.
+			' when isCLOSING is already set. Hiding first takes the window off screen, isCLOSING lets
+			' Exit close the rest, and e.Cancel stays False so this close proceeds.
 			EXPLORER0EXPLORER0.Hide()
+			proj.isCLOSING = True
 			Application.Exit()
 		Else
 			' Cancelling keeps the form and its controls alive, so the close becomes a hide.
@@ -85,6 +86,7 @@ Partial Module CodeAlg
 			e.Cancel = True
 		ElseIf UCase(EDIT0EDIT0.Props.MainForm) = UCase(trans("Да", False, False, False, False)) Or proj.isCLOSING Then
 			EDIT0EDIT0.Hide()
+			proj.isCLOSING = True
 			Application.Exit()
 		Else
 			e.Cancel = True
@@ -108,6 +110,7 @@ Partial Module CodeAlg
 			e.Cancel = True
 		ElseIf UCase(ASCIIEDIT0ASCIIEDIT0.Props.MainForm) = UCase(trans("Да", False, False, False, False)) Or proj.isCLOSING Then
 			ASCIIEDIT0ASCIIEDIT0.Hide()
+			proj.isCLOSING = True
 			Application.Exit()
 		Else
 			e.Cancel = True
@@ -131,6 +134,7 @@ Partial Module CodeAlg
 			e.Cancel = True
 		ElseIf UCase(LIST0LIST0.Props.MainForm) = UCase(trans("Да", False, False, False, False)) Or proj.isCLOSING Then
 			LIST0LIST0.Hide()
+			proj.isCLOSING = True
 			Application.Exit()
 		Else
 			e.Cancel = True
@@ -154,6 +158,7 @@ Partial Module CodeAlg
 			e.Cancel = True
 		ElseIf UCase(TABLE0TABLE0.Props.MainForm) = UCase(trans("Да", False, False, False, False)) Or proj.isCLOSING Then
 			TABLE0TABLE0.Hide()
+			proj.isCLOSING = True
 			Application.Exit()
 		Else
 			e.Cancel = True
@@ -173,6 +178,7 @@ Partial Module CodeAlg
 			e.Cancel = True
 		ElseIf UCase(STORE0STORE0.Props.MainForm) = UCase(trans("Да", False, False, False, False)) Or proj.isCLOSING Then
 			STORE0STORE0.Hide()
+			proj.isCLOSING = True
 			Application.Exit()
 		Else
 			e.Cancel = True
@@ -192,6 +198,7 @@ Partial Module CodeAlg
 			e.Cancel = True
 		ElseIf UCase(INVENTORY0INVENTORY0.Props.MainForm) = UCase(trans("Да", False, False, False, False)) Or proj.isCLOSING Then
 			INVENTORY0INVENTORY0.Hide()
+			proj.isCLOSING = True
 			Application.Exit()
 		Else
 			e.Cancel = True
@@ -211,6 +218,7 @@ Partial Module CodeAlg
 			e.Cancel = True
 		ElseIf UCase(_Useful_objects0_Useful_objects0.Props.MainForm) = UCase(trans("Да", False, False, False, False)) Or proj.isCLOSING Then
 			_Useful_objects0_Useful_objects0.Hide()
+			proj.isCLOSING = True
 			Application.Exit()
 		Else
 			e.Cancel = True

@@ -60,16 +60,16 @@ Partial Module CodeAlg
     Public Sub ASCIIEDIT0ASCIIEDIT0_Formclosing(sender As Object, e As FormClosingEventArgs) Handles ASCIIEDIT0ASCIIEDIT0.FormClosing
         If peremens.RunProj.isINITIALIZATED Then Exit Sub
         Dim psob As New PropertysSobyt(ASCIIEDIT0ASCIIEDIT0.MyObj, e, Nothing, "Form closing")
-        peremens.RunProj.GetObjFromUniqName("ASCIIEDIT.ASCIIEDIT").Props.Show()
         peremens.RunProj.GetObjFromUniqName("_Useful objects._Files and paths").Props.Saveinfile(peremens.RunProj.GetObjFromUniqName("ASCIIEDIT.FILE").Props.Value, peremens.RunProj.GetObjFromUniqName("ASCIIEDIT.Text1").Props.Text, "ascii")
         psob.Zavershit()
     End Sub
     ''' <summary>
-    ''' Unlike the UTF-8 handler, this one only loads the text and does not call Show.
+    ''' Like the UTF-8 handler, this one shows the editor first, then loads the text as ascii.
     ''' </summary>
     Public Sub ASCIIEDIT0FILE0_Changedvalue(sender As Object, e As EventArgs) Handles ASCIIEDIT0FILE0.ChangedValue
         If peremens.RunProj.isINITIALIZATED Then Exit Sub
         Dim psob As New PropertysSobyt(ASCIIEDIT0FILE0.MyObj, e, Nothing, "Changed value")
+        peremens.RunProj.GetObjFromUniqName("ASCIIEDIT.ASCIIEDIT").Props.Show()
         peremens.RunProj.GetObjFromUniqName("ASCIIEDIT.Text1").Props.Text = peremens.RunProj.GetObjFromUniqName("_Useful objects._Files and paths").Props.Openfile(peremens.RunProj.GetObjFromUniqName("ASCIIEDIT.FILE").Props.Value, "ascii")
         psob.Zavershit()
     End Sub

@@ -141,9 +141,11 @@ Public Class ExplorerTests
         Write("plain.txt", "abc")
         EXPLORER0Text20.Text = "plain.txt"
         EXPLORER0Button60.PerformClick()
+        Assert.True(ASCIIEDIT0ASCIIEDIT0.Visible)
         Assert.Equal("abc", ASCIIEDIT0Text10.Text)
         ASCIIEDIT0Text10.Text = "xyz"
         ASCIIEDIT0ASCIIEDIT0.Close()
+        Assert.False(ASCIIEDIT0ASCIIEDIT0.Visible)
         Assert.Equal("xyz", IO.File.ReadAllText("plain.txt"))
     End Sub
 
