@@ -448,8 +448,9 @@ namespace Bravenia.Logic.Player
 		public virtual void SleepOn()
 		{
 			// m_pWinHost stays null until CPreviewHwndHost.SetCallback calls SetWindowHost. A
-			// sleep notification before that throws NullReferenceException.
-			m_pWinHost.SleepOn(); 
+			// sleep notification before that reaches no host.
+			if( null != m_pWinHost )
+				m_pWinHost.SleepOn(); 
 
 		}
 
