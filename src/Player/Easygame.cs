@@ -46,7 +46,7 @@ namespace Player
         public Easygame()
         {
             InitializeComponent();
-            // The record is read once here, before any run.
+            // The record is read once here, before any run; Save keeps a new one up to date.
             highestScore = getHighestScore();//呼叫取最⾼紀錄function
             Reset();//開始遊戲
         }
@@ -278,6 +278,7 @@ namespace Player
             if ((min * 60 + sec) < highestScore)//判斷秒數是否小於最⾼分
             {
                 saveHighestScore(min * 60 + sec);//呼叫function
+                highestScore = min * 60 + sec;
                 MessageBox.Show("你打破了⽬前的最快紀錄：" + min.ToString() + "分" + sec.ToString() + "秒！");
             }
             else//沒有
@@ -321,8 +322,9 @@ namespace Player
         private void check_Tick(object sender, EventArgs e)//確認hero是否抓到怪物
         {
             // Two 32x32 sprites count as touching when their boxes overlap or share an edge, e.g.
-            // hero X 100 and monster X 132 still counts. Either hero can score.
-            if ((hero.Location.X <= monster.Location.X + 32 && monster.Location.X <= hero.Location.X + 32 && hero.Location.Y <= monster.Location.Y + 32 && monster.Location.Y <= hero.Location.Y + 32) || (hero2.Location.X <= monster.Location.X + 32 && monster.Location.X <= hero2.Location.X + 32 && hero2.Location.Y <= monster.Location.Y + 32 && monster.Location.Y <= hero2.Location.Y + 32))
+            // hero X 100 and monster X 132 still counts. Either hero can score, the second only when
+            // two play.
+            if ((hero.Location.X <= monster.Location.X + 32 && monster.Location.X <= hero.Location.X + 32 && hero.Location.Y <= monster.Location.Y + 32 && monster.Location.Y <= hero.Location.Y + 32) || (!p && hero2.Location.X <= monster.Location.X + 32 && monster.Location.X <= hero2.Location.X + 32 && hero2.Location.Y <= monster.Location.Y + 32 && monster.Location.Y <= hero2.Location.Y + 32))
             {
                 monstercaught++;
                 Catch.Text = "捕捉哥布林:" + monstercaught.ToString() + "隻";

@@ -26,7 +26,7 @@ public class Hardgame : Form
 	public bool p;
 
 	/// <summary>
-	/// Best time in total seconds, read once at construction.
+	/// Best time in total seconds, read once at construction and updated when Save sets a new one.
 	/// </summary>
 	private int highestScore;
 
@@ -350,6 +350,7 @@ public class Hardgame : Form
 		if (min * 60 + sec < highestScore)
 		{
 			saveHighestScore(min * 60 + sec);
+			highestScore = min * 60 + sec;
 			MessageBox.Show("你打破了⽬前的最快紀錄：" + min.ToString() + "分" + sec.ToString() + "秒！");
 		}
 		else
@@ -382,7 +383,7 @@ public class Hardgame : Form
 				Reset();
 			}
 		}
-		else if (hero2.Location.X <= monster.Location.X + 32 && monster.Location.X <= hero2.Location.X + 32 && hero2.Location.Y <= monster.Location.Y + 32 && monster.Location.Y <= hero2.Location.Y + 32)
+		else if (!p && hero2.Location.X <= monster.Location.X + 32 && monster.Location.X <= hero2.Location.X + 32 && hero2.Location.Y <= monster.Location.Y + 32 && monster.Location.Y <= hero2.Location.Y + 32)
 		{
 			monstercaught++;
 			Catch.Text = "捕捉哥布林:" + monstercaught.ToString() + "隻";
@@ -468,7 +469,7 @@ public class Hardgame : Form
 		this.hero.Size = new System.Drawing.Size(32, 32);
 		this.hero.TabIndex = 4;
 		this.hero.TabStop = false;
-		this.timer1.Enabled = true;
+		this.timer1.Enabled = false;
 		this.timer1.Interval = 1000;
 		this.timer1.Tick += new System.EventHandler(this.timer1_Tick);
 		this.delay.Enabled = true;

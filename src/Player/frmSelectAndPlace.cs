@@ -193,6 +193,8 @@ namespace Player
                         }
                         graphics2.DrawImage(image, p);
                     }
+                    listMove.Add(rect2);
+                    listRecive.Add(array[i]);
                 }
                 // Replacing the Image raises another paint. canRun is already cleared below, so
                 // the replay does not repeat.
@@ -222,6 +224,7 @@ namespace Player
                     Image image = pictureBox1.Image;
                     Bitmap bitmap = new Bitmap(image);
                     copyImage = bitmap.Clone(rectangle, bitmap.PixelFormat);
+                    bitmap.Dispose();
                     oldRect = rectangle;
                     lastPick = 1;
                     break;
@@ -260,6 +263,7 @@ namespace Player
                         Image image2 = pictureBox1.Image;
                         Bitmap bitmap2 = new Bitmap(image2);
                         copyImage = bitmap2.Clone(rectangle3, bitmap2.PixelFormat);
+                        bitmap2.Dispose();
                         oldRect = rectangle3;
                         lastPick = 2;
                         break;
@@ -348,6 +352,7 @@ namespace Player
             // A drop over an area of another group changes nothing and leaves copyImage set.
             if (!canDrop)
             {
+                bitmap.Dispose();
                 return;
             }
             if (copyImage != null)
@@ -371,11 +376,15 @@ namespace Player
                         {
                             PointF p = new PointF(rectangle.X, rectangle.Y);
                             PointF p2 = new PointF(oldRect.X, oldRect.Y);
-                            // Taking a piece back from a target leaves that target unblanked. Only
-                            // a source left behind is filled white.
+                            // A source left behind is filled white, and a target taken from shows
+                            // its part of the original picture again.
                             if (dragType == "SingleInstance" && lastPick != 2)
                             {
                                 graphics2.DrawImage(bitmap2, p2);
+                            }
+                            else if (lastPick == 2)
+                            {
+                                graphics2.DrawImage(this.image, oldRect, oldRect, GraphicsUnit.Pixel);
                             }
                             graphics2.DrawImage(image3, p);
                         }
@@ -392,7 +401,6 @@ namespace Player
                             listRecive.Remove(oldRect);
                         }
                         image = bitmap;
-                        canRun = true;
                         break;
                     }
                 }
@@ -521,6 +529,10 @@ namespace Player
                 if (image != null)
                 {
                     pictureBox1.Image = image;
+                }
+                else
+                {
+                    bitmap.Dispose();
                 }
                 copyImage = null;
             }

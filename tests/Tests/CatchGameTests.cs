@@ -62,6 +62,9 @@ namespace Tests
                 using (Form game = Level(type))
                 {
                     Control hero = Messages.Find(game, "hero"), monster = Messages.Find(game, "monster");
+                    Assert.False(Timer(game, "timer1").Enabled);
+                    monster.Location = new Point(165, 208);
+                    Tick(game, "check");
                     Key(game, Keys.Right);
                     Assert.True(Timer(game, "timer1").Enabled);
                     Assert.True(Timer(game, "Right").Enabled);
@@ -158,6 +161,37 @@ namespace Tests
                 ((Button)Messages.Find(form, "button2")).PerformClick();
                 RectangleInfo answer = Assert.Single(saved);
                 Assert.Equal(new[] { 0, 0, 20, 20 }, new[] { answer.X, answer.Y, answer.Width, answer.Height });
+            }
+        }
+
+        [Fact]
+        public void ASavedPieceCanBeTakenBackAndAReturnedPieceStaysWhereItIsDropped()
+        {
+            var image = new Bitmap(200, 40);
+            using (Graphics g = Graphics.FromImage(image))
+            {
+                g.Clear(Color.White);
+                g.FillRectangle(Brushes.Red, 0, 0, 20, 20);
+                g.FillRectangle(Brushes.Blue, 30, 0, 20, 20);
+            }
+            Func<int, RecInfo> area = x => new RecInfo { Group = 1, Info = new RectangleInfo { X = x, Y = 0, Width = 20, Height = 20 } };
+            using (var form = new Player.frmSelectAndPlace(1, "SingleInstance", image, new List<RecInfo> { area(0), area(30) },
+                new List<RecInfo> { area(100), area(130) }, new List<RectangleInfo> { area(30).Info }, answers => { }))
+            {
+                form.Show();
+                var box = (PictureBox)Messages.Find(form, "pictureBox1");
+                Action<string, int> mouse = (e, x) => Messages.Call(box, e, new MouseEventArgs(MouseButtons.Left, 1, x, 5, 0));
+                Func<int, int> pixel = x => ((Bitmap)box.Image).GetPixel(x, 5).ToArgb();
+                box.Refresh();
+                mouse("OnMouseDown", 5);
+                mouse("OnMouseMove", 135);
+                mouse("OnMouseUp", 135);
+                mouse("OnMouseDown", 105);
+                mouse("OnMouseMove", 5);
+                mouse("OnMouseUp", 5);
+                box.Refresh();
+                Assert.Equal(new[] { Color.Blue, Color.White, Color.White, Color.Red }.Select(c => c.ToArgb()),
+                    new[] { 5, 35, 105, 135 }.Select(pixel));
             }
         }
     }
