@@ -134,12 +134,13 @@ namespace PLayer
         private void form1_FormClosing(object sender, FormClosingEventArgs e)
         {
             Application.RemoveMessageFilter(this);
+            _timer.Stop();
         }
 
         public bool PreFilterMessage(ref Message m)
         {
             value = 5;
-            if (m.Msg != 256U)
+            if (m.Msg != 256U || ModifierKeys.HasFlag(Keys.Control))
             {
                 return false;
             }
@@ -198,6 +199,10 @@ namespace PLayer
             else if (key == Keys.W)
             {
                 axWindowsMediaPlayer1.settings.rate += 0.25;
+            }
+            else
+            {
+                return false;
             }
 
             return true;

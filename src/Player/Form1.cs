@@ -62,7 +62,8 @@ namespace PLayer
 
             this.Text = Program.applicationName + " Desktop Application";
 
-            // Every key-down reaches the filter first and is swallowed by returning true.
+            // Every key-down reaches the filter first; those it acts on are swallowed by returning true,
+            // and with Ctrl held they go on to the player's own key handler.
             Application.AddMessageFilter(this);
         }
         /// <summary>

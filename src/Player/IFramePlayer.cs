@@ -43,7 +43,7 @@ namespace PLayer
                     Directory.CreateDirectory(Program._cacheFolderPath);
                 }
                 CoreWebView2EnvironmentOptions coreWebView2EnvironmentOptions = new CoreWebView2EnvironmentOptions(
-                      "--disable-site-isolation-trials --disable-web-security");
+                      "--disable-site-isolation-trials");
                 CoreWebView2Environment coreWebView2Environment = await CoreWebView2Environment.CreateAsync(null, Program._cacheFolderPath, coreWebView2EnvironmentOptions);
                 await webView21.EnsureCoreWebView2Async(coreWebView2Environment);
             }
@@ -85,6 +85,8 @@ namespace PLayer
         }
         private void CoreWebView2InitializationCompleted(object sender, EventArgs e)
         {
+            // A failed start reaches Form2_Load's catch, which shows it.
+            if (webView21.CoreWebView2 == null) return;
             if (Program.domain == "http://devsite.example")
             {
                 webView21.CoreWebView2.Settings.IsScriptEnabled = true;
@@ -223,9 +225,8 @@ namespace PLayer
         {
             if (e.PermissionKind == CoreWebView2PermissionKind.Microphone || e.PermissionKind == CoreWebView2PermissionKind.Camera || e.PermissionKind == CoreWebView2PermissionKind.Notifications)
             {
-                
-
-                e.State = CoreWebView2PermissionState.Allow;
+                // The browser asks the user.
+                e.State = CoreWebView2PermissionState.Default;
             }
             else
             {

@@ -160,12 +160,13 @@ namespace PLayer
             catch (Exception)
             { }
 
-            if (
+            // Las cabeceras de la máquina solo van al propio sitio
+            if (e.Request.Uri.StartsWith(Program.domain + "/", StringComparison.OrdinalIgnoreCase) && (
                 e.Request.Uri.EndsWith("/login", StringComparison.OrdinalIgnoreCase) ||
                 e.Request.Uri.EndsWith("/register", StringComparison.OrdinalIgnoreCase) ||
                 e.Request.Uri.IndexOf("/select-tenants", StringComparison.OrdinalIgnoreCase) >= 0
                 ||
-                e.Request.Uri.EndsWith("/api/verify-platform", StringComparison.OrdinalIgnoreCase))
+                e.Request.Uri.EndsWith("/api/verify-platform", StringComparison.OrdinalIgnoreCase)))
             {
                 try
                 {
@@ -217,12 +218,12 @@ namespace PLayer
         //Cada vez que la web necesite
         private void CoreWebView2_PermissionRequested(object? sender, CoreWebView2PermissionRequestedEventArgs e)
         {
-            // Permite automáticamente permisos de cámara, micrófono y notificaciones
+            // Cámara, micrófono y notificaciones: el navegador pide permiso al usuario
             if (e.PermissionKind == CoreWebView2PermissionKind.Camera ||
                 e.PermissionKind == CoreWebView2PermissionKind.Microphone ||
                 e.PermissionKind == CoreWebView2PermissionKind.Notifications)
             {
-                e.State = CoreWebView2PermissionState.Allow; // Permitir el acceso
+                e.State = CoreWebView2PermissionState.Default; // El usuario decide
             }
             else
             {
@@ -234,6 +235,8 @@ namespace PLayer
         //Enlaces externos
         private void CoreWebView2_NewWindowRequested(object? sender, CoreWebView2NewWindowRequestedEventArgs e)
         {
+            // Las páginas de otros sitios abren su propia ventana del navegador
+            if (!e.Uri.StartsWith(Program.domain + "/", StringComparison.OrdinalIgnoreCase)) return;
             e.Handled = true; // Indicar que manejamos la apertura de la ventana
             // Cargar la URL en el control actual
             webView21.CoreWebView2.Navigate(e.Uri);
@@ -532,6 +535,8 @@ namespace PLayer
             {
                 this.Controls.Remove(navigationPanel);
                 navigationPanel.Dispose();
+                hideTimer.Dispose();
+                shrinkTimer.Dispose();
             }
             
             // Crear nuevo panel

@@ -43,11 +43,9 @@ namespace Tests
             form.Visible = false;
             core.PostMessageFromPage("pageLoaded");
             Assert.True(form.Visible);
-            foreach (var kind in new[] { CoreWebView2PermissionKind.Camera, CoreWebView2PermissionKind.Microphone, CoreWebView2PermissionKind.Notifications })
-                Assert.Equal(CoreWebView2PermissionState.Allow, core.RequestPermission(kind));
-            Assert.Equal(CoreWebView2PermissionState.Default, core.RequestPermission(CoreWebView2PermissionKind.Geolocation));
-            Assert.True(core.RequestNewWindow("https://other.example/page"));
-            Assert.Equal("https://other.example/page", core.Source);
+            // No permission is granted without the user: each request takes the browser's default.
+            foreach (var kind in new[] { CoreWebView2PermissionKind.Camera, CoreWebView2PermissionKind.Microphone, CoreWebView2PermissionKind.Notifications, CoreWebView2PermissionKind.Geolocation })
+                Assert.Equal(CoreWebView2PermissionState.Default, core.RequestPermission(kind));
         }
 
         [Fact]
@@ -59,16 +57,23 @@ namespace Tests
                 var headers = new Dictionary<string, CoreWebView2HttpRequestHeaders>();
                 core.WebResourceRequested += (s, e) => headers[e.Request.Uri] = e.Request.Headers;
                 core.Navigate("https://classes.example/courses");
+                core.Navigate("https://other.example/login");
                 core.Navigate("https://classes.example/Login");
                 core.Navigate("https://classes.example/select-tenants?disabled_auto_connect=1");
                 Assert.All(headers.Values, h => Assert.Equal("true", h.GetHeader("desktop-app")));
-                Assert.Null(headers["https://classes.example/courses"].GetHeader("x-desktop-key"));
-                foreach (string uri in headers.Keys.Skip(1))
+                // The machine's key goes only to the site's own host.
+                foreach (string uri in headers.Keys.Take(2))
+                    Assert.Null(headers[uri].GetHeader("x-desktop-key"));
+                foreach (string uri in headers.Keys.Skip(2))
                 {
                     Assert.Equal(MachineKeyProvider.GetMachineKey(), headers[uri].GetHeader("x-desktop-key"));
                     Assert.Equal(MachineName.GetWindowsVersion(), headers[uri].GetHeader("x-desktop-name"));
                 }
                 Toggles(form, core);
+                // A new window of another host is left to the browser; one of the site opens in the view.
+                Assert.False(core.RequestNewWindow("https://other.example/page"));
+                Assert.True(core.RequestNewWindow("https://classes.example/courses"));
+                Assert.Equal("https://classes.example/courses", core.Source);
             });
         }
 
@@ -91,6 +96,11 @@ namespace Tests
                 Assert.Equal(new System.Drawing.Size(25, 25), panel.Size);
                 Messages.Call(panel, "OnMouseEnter", EventArgs.Empty);
                 Assert.Equal(new System.Drawing.Size(140, 35), panel.Size);
+                // While the mouse stays on the panel, no timer left from the start shrinks it.
+                Messages.Call(panel, "OnMouseEnter", EventArgs.Empty);
+                var end = DateTime.Now.AddSeconds(10.5);
+                while (DateTime.Now < end) Application.DoEvents();
+                Assert.Equal(new System.Drawing.Size(140, 35), panel.Size);
             });
         }
 
@@ -102,6 +112,8 @@ namespace Tests
                 Assert.Contains("<div id='user-email' class='rand'>a&amp;b@mail.example</div>", core.Page);
                 Assert.Contains("src ='https://cdn.example/v.mp4?a=1&amp;b=2'", core.Page);
                 Toggles(form, core);
+                Assert.True(core.RequestNewWindow("https://other.example/page"));
+                Assert.Equal("https://other.example/page", core.Source);
             }, "https://cdn.example/v.mp4?a=1&b=2", "video", "a&b@mail.example");
             Start<IFramePlayer>(form => Assert.Contains("src ='https://cdn.example/doc.pdf'", Core(form).Page), "https://cdn.example/doc.pdf", "pdf");
             Start<IFramePlayer>(form => {
@@ -114,20 +126,21 @@ namespace Tests
         [Fact]
         public void TheMediaScreenPlaysTheUrlAndTheKeysControlIt()
         {
+            var timer = (Timer)typeof(PLayer.Form1).GetField("_timer", BindingFlags.NonPublic | BindingFlags.Static).GetValue(null);
             try
             {
                 Start<PLayer.Form1>(form => {
                     var player = PLayer.Form1.axWindowsMediaPlayer1;
-                    void Key(Keys key)
+                    void Key(Keys key, bool consumed = true)
                     {
                         var m = Message.Create(form.Handle, 256, (IntPtr)(int)key, IntPtr.Zero);
-                        Assert.True(form.PreFilterMessage(ref m));
+                        Assert.Equal(consumed, form.PreFilterMessage(ref m));
                     }
                     Assert.Equal("https://cdn.example/v.mp4", player.URL);
                     Assert.Equal(WMPPlayState.wmppsPlaying, player.playState);
                     Key(Keys.Space);
                     Assert.Equal(WMPPlayState.wmppsPaused, player.playState);
-                    Key(Keys.Right);
+                    Key(Keys.Right, false);
                     Assert.Equal(0, player.Ctlcontrols.currentPosition);
                     Key(Keys.Space);
                     Key(Keys.Right);
@@ -148,19 +161,22 @@ namespace Tests
                     Key(Keys.M);
                     Assert.True(player.settings.mute);
                     player.fullScreen = true;
-                    Key(Keys.Escape);
+                    Key(Keys.Escape, false);
                     Assert.False(player.fullScreen);
+                    // A key that the screen does not act on reaches the focused control.
+                    Key(Keys.B, false);
                     // The player's own key event seeks 15 seconds with Ctrl and 60 with Alt.
                     Messages.Call(player, "OnKeyDown", new KeyEventArgs(Keys.Right | Keys.Control));
                     Assert.Equal(20, player.Ctlcontrols.currentPosition);
                     Messages.Call(player, "OnKeyDown", new KeyEventArgs(Keys.Right | Keys.Alt));
                     Assert.Equal(80, player.Ctlcontrols.currentPosition);
                 }, "https://cdn.example/v.mp4");
+                // Closing the window stops the static 500 ms timer, which would read its disposed player.
+                Assert.False(timer.Enabled);
             }
             finally
             {
-                // The screen's static 500 ms timer outlives the window; stop it as the program's exit does.
-                ((Timer)typeof(PLayer.Form1).GetField("_timer", BindingFlags.NonPublic | BindingFlags.Static).GetValue(null)).Stop();
+                timer.Stop();
             }
         }
     }
