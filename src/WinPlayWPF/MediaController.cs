@@ -111,7 +111,7 @@ namespace WinPlayWPF {
                                 isSuccess = false;
                             }
                             if (isSuccess) {
-                                if (ms.Length != buff.Length) {
+                                if (ms.Position != buff.Length) {
                                     isSuccess = false;
                                 }
                                 if (isSuccess) {
@@ -364,9 +364,15 @@ namespace WinPlayWPF {
                         catch {
                             isSuccess = false;
                         }
+                        if (ms.Position != buffer.Length) {
+                            isSuccess = false;
+                        }
                     }
                 }
 
+            }
+            if (!isSuccess) {
+                return null;
             }
             buffer[0] = 137;
             buffer[1] = 80;
@@ -515,7 +521,7 @@ namespace WinPlayWPF {
                     catch {
                         break;
                     }
-                    if (mPauseHttpServer) { continue; }
+                    if (mPauseHttpServer) { context.Response.Abort(); continue; }
                     Cookie cookie = context.Request.Cookies["x"];
                     try {
                         if (mQueryString != Convert.ToInt32(context.Request.QueryString["xy"])) {
@@ -543,7 +549,7 @@ namespace WinPlayWPF {
                     }
 
                     ThreadPool.QueueUserWorkItem((p) => {
-                            if (null == _fs) { return; }
+                            if (null == _fs) { (p as HttpListenerContext).Response.Abort(); return; }
                             int iVideoLength = VideoData.VideoLength;
                             HttpListenerContext ctext = p as HttpListenerContext;
                             HttpListenerResponse Response = ctext.Response;
@@ -577,6 +583,7 @@ namespace WinPlayWPF {
                                             string strStart = RangeHeaderValue.Substring(indexOfEquals + 1, indexOfHyphen - indexOfEquals - 1).Trim();
                                             if (string.IsNullOrEmpty(strStart)) {
                                                 iStart = (iVideoLength - iEnd);
+                                                iEnd = iVideoLength - 1;
                                             }
                                             else {
                                                 int.TryParse(strStart, out iStart);
@@ -621,27 +628,30 @@ namespace WinPlayWPF {
                             TcpClient client = mTCPListener.EndAcceptTcpClient(asyncState);
                             if (!mPauseTCPServer) {
                                 ThreadPool.QueueUserWorkItem((p) => {
+                                    TcpClient connToGoogle;
+                                    byte[] byContent = new byte[103 * 1024];
                                     try {
-                                        mConnToGoogle = new TcpClient(mCloudUri.Host, 80);
+                                        mConnToGoogle = connToGoogle = new TcpClient(mCloudUri.Host, 80);
                                     }
                                     catch {
+                                        client.Close();
                                         mPauseTCPServer = true;
                                         raiseMCEvent(MCEventTypes.FATAL_ERROR_LINK_BROKEN, null);
                                         return;
                                     }
-                                    using (TcpClient client1 = mConnToGoogle) {
+                                    using (TcpClient client1 = connToGoogle) {
                                         using (Stream ns = client.GetStream())
-                                        using (Stream ns1 = mConnToGoogle.GetStream())
-                                        using (Stream ns2 = mConnToGoogle.GetStream()) {
+                                        using (Stream ns1 = client1.GetStream())
+                                        using (Stream ns2 = client1.GetStream()) {
                                             byte[] buff = new byte[HEADERSIZE];
                                             int i = ns.Read(buff, 0, buff.Length);
                                             if (i > 0) {
                                                 int iFrom, iTo;
                                                 byte[] ONWARDHEADER = getOnwardHeader(buff, i, out iFrom, out iTo);
                                                 ns1.Write(ONWARDHEADER, 0, ONWARDHEADER.Length);
-                                                int iRead, iBytesToRead = mbyContent.Length, iTotalRead = 0;
+                                                int iRead, iBytesToRead = byContent.Length, iTotalRead = 0;
                                                 try {
-                                                    while (iBytesToRead > 0 && ((iRead = ns2.Read(mbyContent, iTotalRead, iBytesToRead)) > 0)) {
+                                                    while (iBytesToRead > 0 && ((iRead = ns2.Read(byContent, iTotalRead, iBytesToRead)) > 0)) {
                                                         iTotalRead += iRead;
                                                         iBytesToRead -= iRead;
                                                     }
@@ -653,15 +663,15 @@ namespace WinPlayWPF {
                                                 if (iTotalRead > 0) {
                                                     int iDataLength = 0;
                                                     long iContLength = 0;
-                                                    byte[] buffer = processInwardHeader(mbyContent, iTotalRead, out iDataLength, out iContLength);
+                                                    byte[] buffer = processInwardHeader(byContent, iTotalRead, out iDataLength, out iContLength);
                                                     ns.Write(buffer, 0, iDataLength);
                                                     ns.Flush();
                                                     int iFlush = 0;
                                                     long iTotalWrite = 0;
-                                                    while (true) {
+                                                    while (iTotalWrite < iContLength) {
                                                         try {
-                                                            if ((iRead = ns2.Read(mbyContent, 0, mbyContent.Length)) > 0) {
-                                                                ns.Write(mbyContent, 0, iRead);
+                                                            if ((iRead = ns2.Read(byContent, 0, byContent.Length)) > 0) {
+                                                                ns.Write(byContent, 0, iRead);
                                                                 ++iFlush;
                                                                 if ((iTotalWrite += iRead) >= iContLength) { break; }
                                                             }
@@ -692,6 +702,9 @@ namespace WinPlayWPF {
                                         }
                                     }
                                 });
+                            }
+                            else {
+                                client.Close();
                             }
                             mClientConnected.Set();
                         });
@@ -822,11 +835,13 @@ namespace WinPlayWPF {
                     }
                 }
             }
+            // The body bytes that came with the header go out with it; contLength is what is left.
+            contLength -= length - lastPos - 1;
             using (MemoryStream ms = new MemoryStream()) {
                 sb.Replace("#-QUATATEC-HEADER-#", strHTTP);
                 byte[] converted = Encoding.UTF8.GetBytes(sb.ToString());
                 ms.Write(converted, 0, converted.Length);
-                ms.Write(byData, lastPos + 1, byData.Length - lastPos - 1);
+                ms.Write(byData, lastPos + 1, length - lastPos - 1);
                 byte[] buffer = ms.ToArray();
                 dataLength = buffer.Length;
                 return buffer;
@@ -880,7 +895,7 @@ namespace WinPlayWPF {
                         }
                         continue;
                     }
-                    else if (x.StartsWith("HOST")) {
+                    else if (x.StartsWith("HOST") || x.StartsWith("CONNECTION:")) {
                         continue;
                     }
                     else if (x.StartsWith("GET ")) {
@@ -904,6 +919,9 @@ namespace WinPlayWPF {
                             sb.AppendFormat("Range: bytes={0}-{1}", 1024, Environment.NewLine);
                         }
                         sb.AppendFormat("User-Agent: {1}{0}", Environment.NewLine, getUserAgent());
+                        // One request goes out on each upstream connection, so the server closes it
+                        // after the response and no read waits for bytes that never come.
+                        sb.AppendFormat("Connection: close{0}", Environment.NewLine);
                         sb.Append(temp);
                         break;
                     }
@@ -932,24 +950,29 @@ namespace WinPlayWPF {
             Response.ContentType = "application/octet-stream";
             Response.StatusCode = 206;
             Response.AddHeader("TransferMode.DLNA.ORG", "Streaming;");
-                _fs.Seek(1024 + iStart, SeekOrigin.Begin);
-                int iRead = _fs.Read(_buff, 0, (int)Math.Min((long)_BUFFLEN, iLength));
+            // Requests are served at the same time, so each one reads through its own file stream
+            // into its own buffer.
+            using (FileStream fs = new FileStream(_fs.Name, FileMode.Open, FileAccess.Read, FileShare.Read)) {
+                byte[] buff = new byte[(int)Math.Min((long)_BUFFLEN, iLength)];
+                fs.Seek(1024 + iStart, SeekOrigin.Begin);
+                int iRead = fs.Read(buff, 0, (int)Math.Min((long)_BUFFLEN, iLength));
                 if (iStart < (1024 * 100)) {
-                    Array.Copy(_decryptedBytes, iStart, _buff, 0, (1024 * 100) - iStart);
+                    Array.Copy(_decryptedBytes, iStart, buff, 0, Math.Min((1024 * 100) - iStart, buff.Length));
                 }
                 bool isWriteOk = true;
                 try {
-                    Response.OutputStream.Write(_buff, 0, iRead);
+                    Response.OutputStream.Write(buff, 0, iRead);
                 }
                 catch (Exception ex) {
                     App.WriteLog(string.Format("OS.Write: {0}", ex.Message));
                     isWriteOk = false;
                 }
                 while (isWriteOk && ((iLength -= iRead) > 0) && 
-                    ((iRead = _fs.Read(_buff, 0, (int)Math.Min((long)_BUFFLEN, iLength))) > 0) &&
-                            (_fs.Position <= (iEnd + 1024))) {
-                    Response.OutputStream.Write(_buff, 0, iRead);
+                    ((iRead = fs.Read(buff, 0, (int)Math.Min((long)_BUFFLEN, iLength))) > 0) &&
+                            (fs.Position <= (iEnd + 1024))) {
+                    Response.OutputStream.Write(buff, 0, iRead);
                 }
+            }
             try {
                 Response.OutputStream.Flush();
                 Response.OutputStream.Dispose();
@@ -988,21 +1011,27 @@ namespace WinPlayWPF {
             long iLength = iEnd - iStart + 1;
             int buffSize = 0;
             long temp = iStart;
-            _fs.Seek(1024 + temp, SeekOrigin.Begin);
+            // Requests are served at the same time, so each one reads through its own file stream
+            // into its own buffer.
+            FileStream fs = new FileStream(_fs.Name, FileMode.Open, FileAccess.Read, FileShare.Read);
+            fs.Seek(1024 + temp, SeekOrigin.Begin);
             buffSize = (int)Math.Min((long)_BUFFLEN, iLength);
+            byte[] buff = new byte[buffSize];
             Response.AddHeader("content-range", string.Format("bytes {0}-{1}/{2}", iStart, iStart + buffSize - 1, VideoData.VideoLength));
             Response.ContentLength64 = buffSize;
             Response.ContentType = "application/octet-stream";
             Response.StatusCode = 206;
             Response.AddHeader("TransferMode.DLNA.ORG", "Streaming;");
             
-            _fs.Read(_buff, 0, buffSize);
+            using (fs) {
+                fs.Read(buff, 0, buffSize);
+            }
             if (iStart < (1024 * 100)) {
-                Array.Copy(_decryptedBytes, iStart, _buff, 0, (1024 * 100) - iStart);
+                Array.Copy(_decryptedBytes, iStart, buff, 0, Math.Min((1024 * 100) - iStart, buffSize));
             }
             App.WriteLog(string.Format("Start = {0}, End = {1}, Total = {2}",iStart, iStart+buffSize-1, buffSize));
             try {
-                Response.OutputStream.Write(_buff, 0, buffSize);
+                Response.OutputStream.Write(buff, 0, buffSize);
             }
             catch (Exception ex) {
                 App.WriteLog(string.Format("OS.Write: {0}", ex.Message));
@@ -1025,18 +1054,19 @@ namespace WinPlayWPF {
         public override bool CanWrite { get { return false; } }
         public override void Flush() { throw new NotSupportedException(); }
         public override long Length { get { return VideoData.VideoLength; } }
-        public override long Position { get { return _fs.Position; } set { _fs.Position = value; } }
+        // Positions count from the end of the 1024-byte header.
+        public override long Position { get { return _fs.Position - 1024; } set { _fs.Position = value + 1024; } }
         public override int Read(byte[] buffer, int offset, int count) {
-            long lPos = Position;
+            long lPos = _fs.Position;
             int iRead = _fs.Read(buffer, offset, count);
             if (lPos < (1024 * 101)) {
-                Array.Copy(_decryptedBytes, lPos - 1024, buffer, 0, Math.Min((1024 * 101) - lPos, iRead));
+                Array.Copy(_decryptedBytes, lPos - 1024, buffer, offset, Math.Min((1024 * 101) - lPos, iRead));
             }
             return iRead;
         }
 
         public override long Seek(long offset, SeekOrigin origin) {
-            return _fs.Seek(offset + 1024, origin);
+            return Position = offset + (SeekOrigin.Current == origin ? Position : SeekOrigin.End == origin ? Length : 0);
         }
 
         public override void SetLength(long value) {
