@@ -96,9 +96,10 @@ namespace WinPlayWPF
             using (var db = new LiteDatabase(_dbPath))
             {
                 var ads = db.GetCollection<CAdCampaignImageLinks>(tblAdData);
-                // Least-shown banners come first, ties broken by fewer clicks, so the loop below
-                // rotates impressions evenly across the campaign.
-                var adGrouped = ads.Find(y => y.AdCampaignIDFK == adCampaignID).OrderBy(x => x.Impressions).ThenBy(x => x.Clicks).ToList();
+                // Least-shown banners come first, counting the views since the last import, ties
+                // broken by fewer clicks, so the loop below rotates impressions evenly across the
+                // campaign.
+                var adGrouped = ads.Find(y => y.AdCampaignIDFK == adCampaignID).OrderBy(x => x.Impressions + x.newImpressions).ThenBy(x => x.Clicks).ToList();
                 int totalImpressions = CAdBannerWatchData.getImpressions(adGrouped);
                 // The cap counts against the total from CAdBannerWatchData, not against
                 // newImpressions here; hitting the cap exactly still shows an ad, only going past
@@ -125,12 +126,15 @@ namespace WinPlayWPF
                         try
                         {
                             // OnLoad reads the whole file now, so the .dat file is not held open
-                            // after the call returns.
-                            return new BitmapImage(new Uri(adImage))
-                            {
-                                CacheOption = BitmapCacheOption.OnLoad,
-                                CreateOptions = BitmapCreateOptions.IgnoreImageCache
-                            };
+                            // after the call returns; the options count only when set before
+                            // EndInit.
+                            var image = new BitmapImage();
+                            image.BeginInit();
+                            image.CacheOption = BitmapCacheOption.OnLoad;
+                            image.CreateOptions = BitmapCreateOptions.IgnoreImageCache;
+                            image.UriSource = new Uri(adImage);
+                            image.EndInit();
+                            return image;
                         }
                         catch
                         {
