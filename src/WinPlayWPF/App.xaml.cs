@@ -258,6 +258,7 @@ namespace WinPlayWPF
                         CopyDataStructPtr = Marshal.AllocCoTaskMem(Marshal.SizeOf(oData));
                         Marshal.StructureToPtr(oData, CopyDataStructPtr, true);
                         SendMessage(hWndTemp, WM_COPYDATA, IntPtr.Zero, CopyDataStructPtr);
+                        Marshal.FreeHGlobal(oData.lpData);
                     }
                     catch (Exception ex)
                     {
