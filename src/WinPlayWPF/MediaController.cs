@@ -14,7 +14,6 @@ namespace WinPlayWPF {
         private readonly HttpListener _listener = new HttpListener();
         private const int HEADERSIZE = 2048;
         private ManualResetEvent mClientConnected = new ManualResetEvent(false);
-        private byte[] mbyContent = new byte[103 * 1024];
         internal CVideoData VideoData = new CVideoData();
         private int iCookie = -1;
         private int mQueryString = -1;
@@ -44,10 +43,8 @@ namespace WinPlayWPF {
         private string mUserAgent;
         private byte[] _decryptedBytes;
         private string mStrUserAgent;
-        private byte[] _buff;
         public MediaController( string url, int tcpPort ) {
             if (null != url) {
-                _buff = new byte[_BUFFLEN];
                 _url = url;
                 _listener.Prefixes.Add(url);
                 _listener.IgnoreWriteExceptions = true;
