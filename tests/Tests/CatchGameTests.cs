@@ -124,26 +124,38 @@ namespace Tests
             }
         }
 
-        [Fact]
-        public void APieceGoesOnlyToATargetOfItsGroupAndResetAndOkWork()
+        // A picture with a red piece at x 0 and a blue one at x 30, and 20-pixel areas on its top row.
+        static Bitmap Picture()
         {
             var image = new Bitmap(200, 40);
             using (Graphics g = Graphics.FromImage(image))
             {
                 g.Clear(Color.White);
                 g.FillRectangle(Brushes.Red, 0, 0, 20, 20);
+                g.FillRectangle(Brushes.Blue, 30, 0, 20, 20);
             }
-            Func<int, int, int, RecInfo> area = (group, x, y) =>
-                new RecInfo { Group = group, Info = new RectangleInfo { X = x, Y = y, Width = 20, Height = 20 } };
+            return image;
+        }
+
+        static RecInfo Area(int group, int x) => new RecInfo { Group = group, Info = new RectangleInfo { X = x, Y = 0, Width = 20, Height = 20 } };
+
+        static void Mouse(PictureBox box, string e, int x) => Messages.Call(box, e, new MouseEventArgs(MouseButtons.Left, 1, x, 5, 0));
+
+        static Color Pixel(PictureBox box, int x) => ((Bitmap)box.Image).GetPixel(x, 5);
+
+        [Fact]
+        public void APieceGoesOnlyToATargetOfItsGroupAndResetAndOkWork()
+        {
+            Bitmap image = Picture();
             List<RectangleInfo> saved = null;
             using (var form = new Player.frmSelectAndPlace(1, "SingleInstance", image,
-                new List<RecInfo> { area(1, 0, 0), area(2, 30, 0) }, new List<RecInfo> { area(1, 100, 0), area(2, 130, 0) },
+                new List<RecInfo> { Area(1, 0), Area(2, 30) }, new List<RecInfo> { Area(1, 100), Area(2, 130) },
                 null, answers => saved = answers))
             {
                 form.Show();
                 var box = (PictureBox)Messages.Find(form, "pictureBox1");
-                Action<string, int> mouse = (e, x) => Messages.Call(box, e, new MouseEventArgs(MouseButtons.Left, 1, x, 5, 0));
-                Func<int, Color> pixel = x => ((Bitmap)box.Image).GetPixel(x, 5);
+                Action<string, int> mouse = (e, x) => Mouse(box, e, x);
+                Func<int, Color> pixel = x => Pixel(box, x);
                 mouse("OnMouseDown", 5);
                 mouse("OnMouseMove", 135);
                 mouse("OnMouseUp", 135);
@@ -167,21 +179,13 @@ namespace Tests
         [Fact]
         public void ASavedPieceCanBeTakenBackAndAReturnedPieceStaysWhereItIsDropped()
         {
-            var image = new Bitmap(200, 40);
-            using (Graphics g = Graphics.FromImage(image))
-            {
-                g.Clear(Color.White);
-                g.FillRectangle(Brushes.Red, 0, 0, 20, 20);
-                g.FillRectangle(Brushes.Blue, 30, 0, 20, 20);
-            }
-            Func<int, RecInfo> area = x => new RecInfo { Group = 1, Info = new RectangleInfo { X = x, Y = 0, Width = 20, Height = 20 } };
-            using (var form = new Player.frmSelectAndPlace(1, "SingleInstance", image, new List<RecInfo> { area(0), area(30) },
-                new List<RecInfo> { area(100), area(130) }, new List<RectangleInfo> { area(30).Info }, answers => { }))
+            using (var form = new Player.frmSelectAndPlace(1, "SingleInstance", Picture(), new List<RecInfo> { Area(1, 0), Area(1, 30) },
+                new List<RecInfo> { Area(1, 100), Area(1, 130) }, new List<RectangleInfo> { Area(1, 30).Info }, answers => { }))
             {
                 form.Show();
                 var box = (PictureBox)Messages.Find(form, "pictureBox1");
-                Action<string, int> mouse = (e, x) => Messages.Call(box, e, new MouseEventArgs(MouseButtons.Left, 1, x, 5, 0));
-                Func<int, int> pixel = x => ((Bitmap)box.Image).GetPixel(x, 5).ToArgb();
+                Action<string, int> mouse = (e, x) => Mouse(box, e, x);
+                Func<int, int> pixel = x => Pixel(box, x).ToArgb();
                 box.Refresh();
                 mouse("OnMouseDown", 5);
                 mouse("OnMouseMove", 135);
