@@ -22,9 +22,9 @@ static class Program
 {
     [DllImport("user32.dll")] static extern bool SetProcessDPIAware();
 
-    static string Hash(string p) {
+    static string Hash(string path) {
         // Lowercase hex without dashes, the same form as the expected constants.
-        using (var h = SHA256.Create()) using (var s = File.OpenRead(p)) return BitConverter.ToString(h.ComputeHash(s)).Replace("-", "").ToLowerInvariant();
+        using (var h = SHA256.Create()) using (var s = File.OpenRead(path)) return BitConverter.ToString(h.ComputeHash(s)).Replace("-", "").ToLowerInvariant();
     }
 
     static void SetSize(string file, int width, int height)
@@ -35,8 +35,7 @@ static class Program
         byte[] original = File.ReadAllBytes(file);
         string text = latin.GetString(original);
         string[][] values = { new[] { "screenwidth", width.ToString() }, new[] { "screenheight", height.ToString() } };
-        for (int i = 0; i < values.Length; i++) {
-            string[] value = values[i];
+        foreach (string[] value in values) {
             // Multiline anchors match one line per key, and the lookahead leaves a trailing CR in
             // place so CRLF files keep their line endings. The key is written back in lowercase,
             // so "ScreenWidth=800" becomes "screenwidth=1920".
@@ -75,7 +74,7 @@ static class Program
     {
         try
         {
-            System.Net.ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12;
+            ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12;
             using (var link = new GameLink())
             {
                 // Any command-line argument ends the launcher with code 2 before anything is
@@ -87,8 +86,7 @@ static class Program
                 if (!File.Exists(exe) || Hash(exe) != expected) throw new InvalidDataException("Please extract the complete ZIP to a folder, then open Play Tantra Evolution again.");
 
                 byte[] metadata;
-                string unusedMetadataToken;
-                try { metadata = GameLink.Fetch("/api/version", null, out unusedMetadataToken); }
+                try { metadata = GameLink.Fetch("/api/version", null, out _); }
                 catch { throw new IOException("The Tantra Evolution server is unavailable. Check your internet connection and try again."); }
                 var serializer = new JavaScriptSerializer();
                 var version = serializer.Deserialize<Dictionary<string, object>>(Encoding.UTF8.GetString(metadata));
@@ -105,8 +103,7 @@ static class Program
                 SetProcessDPIAware();
                 Rectangle area = Screen.PrimaryScreen.Bounds;
                 string[] configFiles = { "HTSpec.cfg", "system/HTSpec.cfg", "system/HTStartup.cfg" };
-                for (int i = 0; i < configFiles.Length; i++) {
-                    string file = configFiles[i];
+                foreach (string file in configFiles) {
                     SetSize(Path.Combine(root, file), area.Width, area.Height);
                 }
                 var psi = new ProcessStartInfo(exe, "6.9.0.6 6.9.0.6") { WorkingDirectory = root, UseShellExecute = false };
@@ -239,7 +236,7 @@ sealed class GameLink : IDisposable
         string target = request[1];
         int question = target.IndexOf('?');
         string requestedPath = question < 0 ? target : target.Substring(0, question);
-        if (requestedPath == "/etc/gamelogin/LoginResult.php") { string unusedRealmToken; try { Reply(local, 200, Fetch("/api/game/realms", null, out unusedRealmToken)); } catch { Reply(local, 502, denied); } return; }
+        if (requestedPath == "/etc/gamelogin/LoginResult.php") { try { Reply(local, 200, Fetch("/api/game/realms", null, out _)); } catch { Reply(local, 502, denied); } return; }
         if (requestedPath != "/etc/gamelogin/login.php") { Reply(local, 404, denied); return; }
         int version;
         // Every login attempt clears the current token and takes a new number. A slower earlier
