@@ -7,7 +7,7 @@ using System.Collections.Generic;
 /// </summary>
 public abstract class PlayerCPU : NetworkBehaviour
 {
-    private float timeSinceLastDecision = 0;
+    private float lastDecisionTime = 0;
     /// <summary>
     /// The first decision comes after 0.5 s; later intervals are random between 1 and 4 s.
     /// </summary>
@@ -18,7 +18,7 @@ public abstract class PlayerCPU : NetworkBehaviour
     protected UtilityAction currentAction;
     protected abstract class UtilityAction
     {
-        float timeSinceLastDecision = 0;
+        float lastDecisionTime = 0;
         float decisionTick = 0;
 
         protected abstract float decisionTickMin { get; set; }
@@ -33,10 +33,10 @@ public abstract class PlayerCPU : NetworkBehaviour
         /// </summary>
         protected bool PerfomAction()
         {
-            if (Time.time - timeSinceLastDecision > decisionTick)
+            if (Time.time - lastDecisionTime > decisionTick)
             {
                 decisionTick = Random.Range(decisionTickMin, decisionTickMax);
-                timeSinceLastDecision = Time.time;
+                lastDecisionTime = Time.time;
                 return true;
             }
             return false;
@@ -82,11 +82,11 @@ public abstract class PlayerCPU : NetworkBehaviour
     {
         if (!IsOwner) { return; }
 
-        if (Time.time - timeSinceLastDecision > decisionTick)
+        if (Time.time - lastDecisionTime > decisionTick)
         {
             currentAction = Decide();
             decisionTick = Random.Range(decisionTickMin, decisionTickMax);
-            timeSinceLastDecision = Time.time;
+            lastDecisionTime = Time.time;
         }
         if (player != null && currentAction != null)
         {
