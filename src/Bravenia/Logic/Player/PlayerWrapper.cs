@@ -225,7 +225,7 @@ namespace Bravenia.Logic.Player
 		
 		public unsafe bool CreateTimeline()
 		{
-			return (m_pMediaPlayer->CreateTimeline() ? true : false );
+			return m_pMediaPlayer->CreateTimeline();
 		}
 
 		/// <summary>
@@ -484,7 +484,7 @@ namespace Bravenia.Logic.Player
 
 		public unsafe bool FreeResource()
 		{
-			return ((m_pMediaPlayer->FreeResource()) ? true : false);
+			return m_pMediaPlayer->FreeResource();
 		}
 
 		/// <summary>
