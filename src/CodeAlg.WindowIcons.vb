@@ -15,8 +15,8 @@ Partial Module CodeAlg
     '-----------Creation-----------------
     '------------------------------------
     Public Sub EXPLORER0EXPLORER0_Created(ByVal sender As Object, ByVal e As System.EventArgs) Handles EXPLORER0EXPLORER0.Created
-        ' Once RunProj.isINITIALIZATED is set, this handler does nothing, so icons are only
-        ' assigned before that point.
+        ' While RunProj.isINITIALIZATED is set, this handler does nothing, so icons are only
+        ' assigned once the start has cleared it.
         If RunProj.isINITIALIZATED Then Exit Sub
         ' This event record is closed by Sobytie.Zavershit at the end, so any early exit must stay
         ' above this line.
