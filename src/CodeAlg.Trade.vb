@@ -10,9 +10,9 @@ Partial Module CodeAlg
         Dim EventInfo As New PropertysSobyt(INVENTORY0Table10.MyObj, e, Nothing, "Cell double click")
         ' Column 1 of the selected row is the price, and equal funds still sell: a store with 100
         ' and a price of 100 ends at 0.
-        If returnBoolean(toDouble(RunProj.GetObjFromUniqName("STORE.MONEY").Props.Value) >= ToDouble(RunProj.GetObjFromUniqName("INVENTORY.Table1").Props.Itemvalue(RunProj.GetObjFromUniqName("INVENTORY.Table1").Props.Selectedrows, 1))) Then
-            RunProj.GetObjFromUniqName("STORE.MONEY").Props.Value = toDouble(RunProj.GetObjFromUniqName("STORE.MONEY").Props.Value) - ToDouble(RunProj.GetObjFromUniqName("INVENTORY.Table1").Props.Itemvalue(RunProj.GetObjFromUniqName("INVENTORY.Table1").Props.Selectedrows, 1))
-            RunProj.GetObjFromUniqName("EXPLORER.MONEY").Props.Value = toDouble(RunProj.GetObjFromUniqName("EXPLORER.MONEY").Props.Value) + ToDouble(RunProj.GetObjFromUniqName("INVENTORY.Table1").Props.Itemvalue(RunProj.GetObjFromUniqName("INVENTORY.Table1").Props.Selectedrows, 1))
+        If returnBoolean(toDouble(RunProj.GetObjFromUniqName("STORE.MONEY").Props.Value) >= toDouble(RunProj.GetObjFromUniqName("INVENTORY.Table1").Props.Itemvalue(RunProj.GetObjFromUniqName("INVENTORY.Table1").Props.Selectedrows, 1))) Then
+            RunProj.GetObjFromUniqName("STORE.MONEY").Props.Value = toDouble(RunProj.GetObjFromUniqName("STORE.MONEY").Props.Value) - toDouble(RunProj.GetObjFromUniqName("INVENTORY.Table1").Props.Itemvalue(RunProj.GetObjFromUniqName("INVENTORY.Table1").Props.Selectedrows, 1))
+            RunProj.GetObjFromUniqName("EXPLORER.MONEY").Props.Value = toDouble(RunProj.GetObjFromUniqName("EXPLORER.MONEY").Props.Value) + toDouble(RunProj.GetObjFromUniqName("INVENTORY.Table1").Props.Itemvalue(RunProj.GetObjFromUniqName("INVENTORY.Table1").Props.Selectedrows, 1))
             ' Columns 0 and 1 are copied before the next line removes the row, because both are
             ' read from the selected row.
             RunProj.GetObjFromUniqName("STORE.Table1").Props.Rowsadd(RunProj.GetObjFromUniqName("INVENTORY.Table1").Props.Itemvalue(RunProj.GetObjFromUniqName("INVENTORY.Table1").Props.Selectedrows, 0), RunProj.GetObjFromUniqName("INVENTORY.Table1").Props.Itemvalue(RunProj.GetObjFromUniqName("INVENTORY.Table1").Props.Selectedrows, 1), RunProj.GetObjFromUniqName("_Useful objects._Files and paths").Props.Openfile("Config\addToInventory.ini", "ascii"))
