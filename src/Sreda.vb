@@ -262,7 +262,7 @@ Partial Module CodeAlg
 
     ''' <summary>The path with the system's folder separator.</summary>
     Public Function Put(ByVal fail As String) As String
-        Return Convert.ToString(fail).Replace("\"c, IO.Path.DirectorySeparatorChar)
+        Return fail.Replace("\"c, IO.Path.DirectorySeparatorChar)
     End Function
 
     ''' <summary>The UI word for a Russian one; another text comes back as it is. The callers' four
