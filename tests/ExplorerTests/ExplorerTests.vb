@@ -23,7 +23,7 @@ Public Class ExplorerTests
         IO.File.WriteAllText(path, text)
     End Sub
 
-    Private Shared Sub Select0(ByVal table As runTl)
+    Private Shared Sub SelectFirstRow(ByVal table As runTl)
         table.CurrentCell = table.Rows(0).Cells(0)
     End Sub
 
@@ -155,7 +155,7 @@ Public Class ExplorerTests
         STORE0MONEY0.Value = 70
         Assert.Equal({"Your money: $25", "Your money: $25", "Store money: $70", "Store money: $70"}, {STORE0Label20.Text, INVENTORY0Label20.Text, STORE0Label10.Text, INVENTORY0Label10.Text})
         STORE0Table10.Rowsadd("Sword", "30", "sharp")
-        Select0(STORE0Table10)
+        SelectFirstRow(STORE0Table10)
         Messages.CallHidden(STORE0Table10, "OnKeyDown", New KeyEventArgs(Keys.F3))
         Assert.NotEqual("sharp", STORE0Table10.Itemvalue(0, 2))
         Messages.CallHidden(STORE0Table10, "OnKeyDown", New KeyEventArgs(Keys.F4))
@@ -169,21 +169,21 @@ Public Class ExplorerTests
         Write("Config/addToInventory.ini", "new")
         EXPLORER0MONEY0.Value = 0
         INVENTORY0Table10.Rowsadd("Sword", "30", "sharp")
-        Select0(INVENTORY0Table10)
+        SelectFirstRow(INVENTORY0Table10)
         Messages.CallHidden(INVENTORY0Table10, "OnCellDoubleClick", New DataGridViewCellEventArgs(0, 0))
         Assert.Equal({30.0, 70.0}, {EXPLORER0MONEY0.Value, STORE0MONEY0.Value})
         Assert.Equal(0, INVENTORY0Table10.Rows.Count)
         Assert.Equal({"Sword", "30", "new"}, STORE0Table10.Rows(0).Cells.Cast(Of DataGridViewCell).Select(Function(cell) cell.Value))
-        Select0(STORE0Table10)
+        SelectFirstRow(STORE0Table10)
         Messages.CallHidden(STORE0Table10, "OnCellDoubleClick", New DataGridViewCellEventArgs(0, 0))
         Assert.Equal({0.0, 100.0}, {EXPLORER0MONEY0.Value, STORE0MONEY0.Value})
         Assert.Equal(0, STORE0Table10.Rows.Count)
         Assert.Equal("Sword", INVENTORY0Table10.Itemvalue(0, 0))
         STORE0Table10.Rowsadd("Shield", "50", "")
-        Select0(STORE0Table10)
+        SelectFirstRow(STORE0Table10)
         Assert.Equal({"Insufficient funds"}, Messages.Answer(Sub() Messages.CallHidden(STORE0Table10, "OnCellDoubleClick", New DataGridViewCellEventArgs(0, 0))))
         INVENTORY0Table10.Itemvalue(0, 1) = "500"
-        Select0(INVENTORY0Table10)
+        SelectFirstRow(INVENTORY0Table10)
         Assert.Equal({"Store insufficient funds"}, Messages.Answer(Sub() Messages.CallHidden(INVENTORY0Table10, "OnCellDoubleClick", New DataGridViewCellEventArgs(0, 0))))
     End Sub
 
