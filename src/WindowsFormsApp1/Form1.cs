@@ -17,9 +17,9 @@ namespace WindowsFormsApp1
     {
         public Control owner2;
         public string nowPlayFilePath_Filename;
-        public Process ffplay = new System.Diagnostics.Process();
-        public bool ffplayStarted = false;
-        public long ffplayHandleID = 0;
+        public Process player = new System.Diagnostics.Process();
+        public bool playerStarted = false;
+        public long playerHandleID = 0;
         IntPtr nextHandle = IntPtr.Zero;
         public static int GWL_STYLE = -16;
         public bool firstAuth = true;
@@ -180,7 +180,7 @@ namespace WindowsFormsApp1
 
                         this.RegSet(kaizouKey, (aaa.Replace(System.Environment.NewLine, "")));
 
-                        this.XxxFFplay(filepathFilename, entireKey);
+                        this.StartPlayer(filepathFilename, entireKey);
                     }
 
                 }
@@ -344,41 +344,41 @@ namespace WindowsFormsApp1
             }
             else
             {
-                this.XxxFFplay(filepathFilename, "");
+                this.StartPlayer(filepathFilename, "");
             }
 
 
         }
 
 
-        private void XxxFFplay(string filepath, string aesKey)
+        private void StartPlayer(string filepath, string aesKey)
         {
             aesKey = aesKey.Replace(System.Environment.NewLine, "");
 
-            this.ffplay.StartInfo.FileName = @"core\mpv.exe";
+            this.player.StartInfo.FileName = @"core\mpv.exe";
             if (aesKey != "")
             {
-                this.ffplay.StartInfo.Arguments = "--demuxer-lavf-o=decryption_key=" + aesKey + " \"" + filepath + "\"";
+                this.player.StartInfo.Arguments = "--demuxer-lavf-o=decryption_key=" + aesKey + " \"" + filepath + "\"";
             }
             else
             {
-                this.ffplay.StartInfo.Arguments = "\"" + filepath + "\"";
+                this.player.StartInfo.Arguments = "\"" + filepath + "\"";
             }
-            this.ffplay.StartInfo.CreateNoWindow = true;//CreateNoWindowプロパティにtrueを設定してコンソール・ウィンドウを開かない
-            this.ffplay.StartInfo.RedirectStandardOutput = true; // 標準出力のリダイレクション
-            this.ffplay.StartInfo.UseShellExecute = false;        // シェル機能を使用しない
-            this.ffplay.EnableRaisingEvents = true;       // プロセスのイベントを有効にする
-            this.ffplay.OutputDataReceived += (o, e) => Debug.WriteLine(e.Data ?? "NULL", "ffplay");
-            this.ffplay.ErrorDataReceived += (o, e) => Debug.WriteLine(e.Data ?? "NULL", "ffplay");
-            this.ffplay.Exited += (o, e) => Debug.WriteLine("Exited", "ffplay");
-            this.ffplay.Start();
-            this.ffplayStarted = true;
-            this.ffplayHandleID = this.ffplay.MainWindowHandle.ToInt64();
-            Console.WriteLine("ffplayHandleID:" + this.ffplayHandleID.ToString());
+            this.player.StartInfo.CreateNoWindow = true;//CreateNoWindowプロパティにtrueを設定してコンソール・ウィンドウを開かない
+            this.player.StartInfo.RedirectStandardOutput = true; // 標準出力のリダイレクション
+            this.player.StartInfo.UseShellExecute = false;        // シェル機能を使用しない
+            this.player.EnableRaisingEvents = true;       // プロセスのイベントを有効にする
+            this.player.OutputDataReceived += (o, e) => Debug.WriteLine(e.Data ?? "NULL", "ffplay");
+            this.player.ErrorDataReceived += (o, e) => Debug.WriteLine(e.Data ?? "NULL", "ffplay");
+            this.player.Exited += (o, e) => Debug.WriteLine("Exited", "ffplay");
+            this.player.Start();
+            this.playerStarted = true;
+            this.playerHandleID = this.player.MainWindowHandle.ToInt64();
+            Console.WriteLine("ffplayHandleID:" + this.playerHandleID.ToString());
 
 
 
-            this.nextHandle = this.ffplay.MainWindowHandle;
+            this.nextHandle = this.player.MainWindowHandle;
             this.Close();
 
         }

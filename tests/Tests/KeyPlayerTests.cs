@@ -59,7 +59,7 @@ namespace Tests
                 {
                     form.Show();
                     Assert.Empty(Drop(form, video));
-                    Assert.Equal(video, form.ffplay.StandardOutput.ReadLine());
+                    Assert.Equal(video, form.player.StandardOutput.ReadLine());
                     Assert.True(form.IsDisposed);
                 }
             }
