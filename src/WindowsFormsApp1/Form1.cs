@@ -543,16 +543,14 @@ namespace WindowsFormsApp1
 
         private void FileDragDrop(object sender, DragEventArgs e)
         {
-            string[] data1 = (string[])e.Data.GetData(DataFormats.FileDrop);
-            int num = data1.Length;
-            if (num != 1)
+            string[] files = (string[])e.Data.GetData(DataFormats.FileDrop);
+            if (files.Length != 1)
             {
                 MessageBox.Show("指定出来るファイル数は一つです。", "ファイル管理", MessageBoxButtons.OK, MessageBoxIcon.Information);
             }
             else
             {
-                string file_path_string = data1[0];
-                string file_path_name = System.IO.Path.GetFileName(file_path_string);
+                string file_path_string = files[0];
                 string file_path_extension = System.IO.Path.GetExtension(file_path_string);
 
                 if (!string.Equals(file_path_extension, ".mp4", StringComparison.OrdinalIgnoreCase))
