@@ -27,7 +27,7 @@ namespace Player
         {
             Easygame game = new Easygame();
             game.speed = speed;
-            game.p = onePlayer.Checked;
+            game.onePlayer = onePlayer.Checked;
             game.time = time;
             game.setValue();
             game.Show();
@@ -37,7 +37,7 @@ namespace Player
         {
             Normalgame game = new Normalgame();
             game.speed = speed;
-            game.p = onePlayer.Checked;
+            game.onePlayer = onePlayer.Checked;
             game.time = time;
             game.setValue();
             game.Show();
@@ -47,7 +47,7 @@ namespace Player
         {
             Hardgame game = new Hardgame();
             game.speed = speed;
-            game.p = onePlayer.Checked;
+            game.onePlayer = onePlayer.Checked;
             game.time = time;
             game.setValue();
             game.Show();

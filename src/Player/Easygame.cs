@@ -19,7 +19,7 @@ namespace Player
         /// Pixels moved per 10 ms movement tick.
         /// </summary>
         public int speed;//控制速度
-        public bool p;//判斷使⽤者是否選擇雙⼈遊玩
+        public bool onePlayer;//判斷使⽤者是否選擇雙⼈遊玩
         private int highestScore;//最⾼紀錄
         private PictureBox hero;
         private System.Windows.Forms.Timer timer1;
@@ -55,8 +55,8 @@ namespace Player
         {
             Time.Text = time;//時間歸0
             Catch.Text = "捕捉哥布林:" + monstercaught.ToString() + "隻";//抓怪物數量歸零
-            // p true means single player, so hero2 is hidden and disabled; set p before calling.
-            if (p) //為單⼈遊玩
+            // With onePlayer set, hero2 is hidden and disabled; set onePlayer before calling.
+            if (onePlayer) //為單⼈遊玩
             {
                 hero2.Visible = false;
                 hero2.Enabled = false;
@@ -101,8 +101,8 @@ namespace Player
                 }
             }
 
-            // When p is true, WASD is ignored and only the arrow-key hero moves.
-            if (monstercaught < 50 && !p)
+            // With onePlayer set, WASD is ignored and only the arrow-key hero moves.
+            if (monstercaught < 50 && !onePlayer)
             {
                 timer1.Start();
                 chan.Start();
@@ -324,7 +324,7 @@ namespace Player
             // Two 32x32 sprites count as touching when their boxes overlap or share an edge, e.g.
             // hero X 100 and monster X 132 still counts. Either hero can score, the second only when
             // two play.
-            if ((hero.Location.X <= monster.Location.X + 32 && monster.Location.X <= hero.Location.X + 32 && hero.Location.Y <= monster.Location.Y + 32 && monster.Location.Y <= hero.Location.Y + 32) || (!p && hero2.Location.X <= monster.Location.X + 32 && monster.Location.X <= hero2.Location.X + 32 && hero2.Location.Y <= monster.Location.Y + 32 && monster.Location.Y <= hero2.Location.Y + 32))
+            if ((hero.Location.X <= monster.Location.X + 32 && monster.Location.X <= hero.Location.X + 32 && hero.Location.Y <= monster.Location.Y + 32 && monster.Location.Y <= hero.Location.Y + 32) || (!onePlayer && hero2.Location.X <= monster.Location.X + 32 && monster.Location.X <= hero2.Location.X + 32 && hero2.Location.Y <= monster.Location.Y + 32 && monster.Location.Y <= hero2.Location.Y + 32))
             {
                 monstercaught++;
                 Catch.Text = "捕捉哥布林:" + monstercaught.ToString() + "隻";

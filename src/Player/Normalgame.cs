@@ -23,7 +23,7 @@ public class Normalgame : Form
 	/// <summary>
 	/// When false, the second hero is shown and the WASD keys move it.
 	/// </summary>
-	public bool p;
+	public bool onePlayer;
 
 	/// <summary>
 	/// Best time in total seconds, read once at construction and updated when Save sets a new one.
@@ -82,14 +82,14 @@ public class Normalgame : Form
 	}
 
 	/// <summary>
-	/// Copies the time text and catch count into the labels, and shows the second hero only when p
-	/// is false.
+	/// Copies the time text and catch count into the labels, and shows the second hero only when
+	/// onePlayer is false.
 	/// </summary>
 	public void setValue()
 	{
 		Time.Text = time;
 		Catch.Text = "捕捉哥布林:" + monstercaught.ToString() + "隻";
-		if (!p)
+		if (!onePlayer)
 		{
 			hero2.Visible = true;
 			hero2.Enabled = true;
@@ -137,7 +137,7 @@ public class Normalgame : Form
 				Down.Start();
 			}
 		}
-		if (monstercaught < 50 && !p)
+		if (monstercaught < 50 && !onePlayer)
 		{
 			timer1.Start();
 			chan.Start();
@@ -383,7 +383,7 @@ public class Normalgame : Form
 				Reset();
 			}
 		}
-		else if (!p && hero2.Location.X <= monster.Location.X + 32 && monster.Location.X <= hero2.Location.X + 32 && hero2.Location.Y <= monster.Location.Y + 32 && monster.Location.Y <= hero2.Location.Y + 32)
+		else if (!onePlayer && hero2.Location.X <= monster.Location.X + 32 && monster.Location.X <= hero2.Location.X + 32 && hero2.Location.Y <= monster.Location.Y + 32 && monster.Location.Y <= hero2.Location.Y + 32)
 		{
 			monstercaught++;
 			Catch.Text = "捕捉哥布林:" + monstercaught.ToString() + "隻";

@@ -27,7 +27,7 @@ namespace Tests
         {
             var game = (Form)Activator.CreateInstance(type);
             type.GetField("speed").SetValue(game, 4);
-            type.GetField("p").SetValue(game, true);
+            type.GetField("onePlayer").SetValue(game, true);
             game.Show();
             return game;
         }
