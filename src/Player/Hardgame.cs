@@ -327,7 +327,7 @@ public class Hardgame : Form
 	private int getHighestScore()
 	{
 		// This is int.MaxValue when no file exists, so any first finish counts as a new record.
-		int result = 2147483647;
+		int result = int.MaxValue;
 		string path = "hardhighScore.txt";
 		if (File.Exists(path))
 		{

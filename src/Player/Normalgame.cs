@@ -327,7 +327,7 @@ public class Normalgame : Form
 	private int getHighestScore()
 	{
 		// This is int.MaxValue when no file exists, so any first finish counts as a new record.
-		int result = 2147483647;
+		int result = int.MaxValue;
 		string path = "normalhighScore.txt";
 		if (File.Exists(path))
 		{
