@@ -178,14 +178,14 @@ namespace Player
         {
             if (change)
             {
-                hero.Image = (Image)(Properties.Resources.hero);
-                hero2.Image = (Image)(Properties.Resources.hero);
+                hero.Image = Properties.Resources.hero;
+                hero2.Image = Properties.Resources.hero;
                 change = false;
             }
             else
             {
-                hero.Image = (Image)(Properties.Resources.oreh);
-                hero2.Image = (Image)(Properties.Resources.oreh);
+                hero.Image = Properties.Resources.oreh;
+                hero2.Image = Properties.Resources.oreh;
                 change = true;
             }
         }
