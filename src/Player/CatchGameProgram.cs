@@ -10,7 +10,7 @@ namespace Player
 		private static void Main()
 		{
 			System.Windows.Forms.Application.EnableVisualStyles();
-			System.Windows.Forms.Application.SetCompatibleTextRenderingDefault(defaultValue: false);
+			System.Windows.Forms.Application.SetCompatibleTextRenderingDefault(false);
 			System.Windows.Forms.Application.Run(new Form1());
 		}
 	}
