@@ -4,7 +4,6 @@ using System.Drawing;
 using System.Windows.Forms;
 using System.Security.AccessControl;
 using System.Security.Principal;
-using Word = WMPLib;
 using AxWMPLib;
 
 namespace PLayer
@@ -78,7 +77,7 @@ namespace PLayer
             {
                 value = 60;
             }
-            if (e.nKeyCode == 32) // если нажатый клавиша пробел 
+            if ((Keys)e.nKeyCode == Keys.Space) // если нажатый клавиша пробел 
             {
                 if (axWindowsMediaPlayer1.playState == WMPLib.WMPPlayState.wmppsPlaying) //если плеер проигрвает видео то поставить на паузу 
                 {
@@ -89,21 +88,21 @@ namespace PLayer
                     axWindowsMediaPlayer1.Ctlcontrols.play(); //иначе плей
                 }
             }
-            else if (e.nKeyCode == 37 && isPlaying()) // если нажатый клавиша стрелка влево 
+            else if ((Keys)e.nKeyCode == Keys.Left && isPlaying()) // если нажатый клавиша стрелка влево 
             {
                 axWindowsMediaPlayer1.Ctlcontrols.currentPosition = axWindowsMediaPlayer1.Ctlcontrols.currentPosition - value;
                 
             }
-            else if (e.nKeyCode == 39 && isPlaying()) // если нажатый клавиша стрелка вправо 
+            else if ((Keys)e.nKeyCode == Keys.Right && isPlaying()) // если нажатый клавиша стрелка вправо 
             {
                 axWindowsMediaPlayer1.Ctlcontrols.currentPosition = axWindowsMediaPlayer1.Ctlcontrols.currentPosition + value;
             }
-            else if (e.nKeyCode == 38 && isPlaying()) // если нажатый клавиша стрелка вверх 
+            else if ((Keys)e.nKeyCode == Keys.Up && isPlaying()) // если нажатый клавиша стрелка вверх 
             {
                 axWindowsMediaPlayer1.settings.volume = axWindowsMediaPlayer1.settings.volume + value;
                 
             }
-            else if (e.nKeyCode == 40 && isPlaying()) // если нажатый клавиша стрелка вниз 
+            else if ((Keys)e.nKeyCode == Keys.Down && isPlaying()) // если нажатый клавиша стрелка вниз 
             {
                 axWindowsMediaPlayer1.settings.volume = axWindowsMediaPlayer1.settings.volume - value;
                 
@@ -140,13 +139,13 @@ namespace PLayer
         public bool PreFilterMessage(ref Message m)
         {
             value = 5;
-            if (m.Msg != 256U || ModifierKeys.HasFlag(Keys.Control))
+            if (m.Msg != WM_KEYDOWN || ModifierKeys.HasFlag(Keys.Control))
             {
                 return false;
             }
 
-            Word.WMPPlayState playState = axWindowsMediaPlayer1.playState;
-            Keys key = (Keys)(((int)m.WParam) & 65535);
+            WMPLib.WMPPlayState playState = axWindowsMediaPlayer1.playState;
+            Keys key = (Keys)(int)m.WParam & Keys.KeyCode;
 
             if (key == Keys.Escape)
             {
