@@ -68,14 +68,14 @@ namespace PLayer
 
         private void axWindowsMediaPlayer1_KeyDownEvent(object sender, _WMPOCXEvents_KeyDownEvent e)
         {
-            value = 5;
+            step = 5;
             if (e.nShiftState == 2)
             {
-                value = value + 10;
+                step = step + 10;
             }
             if (e.nShiftState == 4)
             {
-                value = 60;
+                step = 60;
             }
             if ((Keys)e.nKeyCode == Keys.Space) // если нажатый клавиша пробел 
             {
@@ -90,21 +90,21 @@ namespace PLayer
             }
             else if ((Keys)e.nKeyCode == Keys.Left && isPlaying()) // если нажатый клавиша стрелка влево 
             {
-                axWindowsMediaPlayer1.Ctlcontrols.currentPosition = axWindowsMediaPlayer1.Ctlcontrols.currentPosition - value;
+                axWindowsMediaPlayer1.Ctlcontrols.currentPosition = axWindowsMediaPlayer1.Ctlcontrols.currentPosition - step;
                 
             }
             else if ((Keys)e.nKeyCode == Keys.Right && isPlaying()) // если нажатый клавиша стрелка вправо 
             {
-                axWindowsMediaPlayer1.Ctlcontrols.currentPosition = axWindowsMediaPlayer1.Ctlcontrols.currentPosition + value;
+                axWindowsMediaPlayer1.Ctlcontrols.currentPosition = axWindowsMediaPlayer1.Ctlcontrols.currentPosition + step;
             }
             else if ((Keys)e.nKeyCode == Keys.Up && isPlaying()) // если нажатый клавиша стрелка вверх 
             {
-                axWindowsMediaPlayer1.settings.volume = axWindowsMediaPlayer1.settings.volume + value;
+                axWindowsMediaPlayer1.settings.volume = axWindowsMediaPlayer1.settings.volume + step;
                 
             }
             else if ((Keys)e.nKeyCode == Keys.Down && isPlaying()) // если нажатый клавиша стрелка вниз 
             {
-                axWindowsMediaPlayer1.settings.volume = axWindowsMediaPlayer1.settings.volume - value;
+                axWindowsMediaPlayer1.settings.volume = axWindowsMediaPlayer1.settings.volume - step;
                 
             }
         }
@@ -138,7 +138,7 @@ namespace PLayer
 
         public bool PreFilterMessage(ref Message m)
         {
-            value = 5;
+            step = 5;
             if (m.Msg != WM_KEYDOWN || ModifierKeys.HasFlag(Keys.Control))
             {
                 return false;
@@ -167,19 +167,19 @@ namespace PLayer
 
             else if (key == Keys.Left && isPlaying()) // если нажатый клавиша стрелка влево 
             {
-                axWindowsMediaPlayer1.Ctlcontrols.currentPosition = axWindowsMediaPlayer1.Ctlcontrols.currentPosition - value;
+                axWindowsMediaPlayer1.Ctlcontrols.currentPosition = axWindowsMediaPlayer1.Ctlcontrols.currentPosition - step;
             }
             else if (key == Keys.Right && isPlaying()) // если нажатый клавиша стрелка вправо 
             {
-                axWindowsMediaPlayer1.Ctlcontrols.currentPosition = axWindowsMediaPlayer1.Ctlcontrols.currentPosition + value;
+                axWindowsMediaPlayer1.Ctlcontrols.currentPosition = axWindowsMediaPlayer1.Ctlcontrols.currentPosition + step;
             }
             else if (key == Keys.Up && isPlaying()) // если нажатый клавиша стрелка вверх 
             {
-                axWindowsMediaPlayer1.settings.volume = axWindowsMediaPlayer1.settings.volume + value;
+                axWindowsMediaPlayer1.settings.volume = axWindowsMediaPlayer1.settings.volume + step;
             }
             else if (key == Keys.Down && isPlaying()) // если нажатый клавиша стрелка вниз 
             {
-                axWindowsMediaPlayer1.settings.volume = axWindowsMediaPlayer1.settings.volume - value;
+                axWindowsMediaPlayer1.settings.volume = axWindowsMediaPlayer1.settings.volume - step;
             }
             else if (key == Keys.A)
             {

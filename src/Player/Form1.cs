@@ -74,7 +74,7 @@ namespace PLayer
         /// Seek seconds and volume step: 5, or in the player key handler 15 and 60 for shift states
         /// 2 and 4.
         /// </summary>
-        int value;
+        int step;
         private const uint WM_KEYDOWN = 256U;
         
     }
