@@ -28,7 +28,7 @@ namespace PLayer
             this.Show();
             this.Activate();
         }
-        private async void Form2_Load(object sender, EventArgs e)
+        private async void IFramePlayer_Load(object sender, EventArgs e)
         {
 
             this.Visible = false;
@@ -60,7 +60,7 @@ namespace PLayer
             ((System.ComponentModel.ISupportInitialize)(this.webView21)).BeginInit();
             this.SuspendLayout();
        
-            this.Load += new System.EventHandler(this.Form2_Load);
+            this.Load += new System.EventHandler(this.IFramePlayer_Load);
             this.webView21.CreationProperties = null;
             this.webView21.DefaultBackgroundColor = System.Drawing.Color.White;
             this.webView21.Location = new System.Drawing.Point(-3, 1);
@@ -75,17 +75,17 @@ namespace PLayer
             this.Name = "IFramePlayer";
             ((System.ComponentModel.ISupportInitialize)(this.webView21)).EndInit();
             this.ResumeLayout(false);
-            this.Resize += new System.EventHandler(this.Form2_Resize);
+            this.Resize += new System.EventHandler(this.IFramePlayer_Resize);
             this.Text = Program.applicationName + " Protected Player V: " + Program.version;
         }
 
-        private void Form2_Resize(object sender, EventArgs e)
+        private void IFramePlayer_Resize(object sender, EventArgs e)
         {
             webView21.Size = this.ClientSize - new Size(webView21.Location);
         }
         private void CoreWebView2InitializationCompleted(object sender, EventArgs e)
         {
-            // A failed start reaches Form2_Load's catch, which shows it.
+            // A failed start reaches IFramePlayer_Load's catch, which shows it.
             if (webView21.CoreWebView2 == null) return;
             if (Program.domain == "http://devsite.example")
             {

@@ -45,7 +45,7 @@ namespace PLayer
             base.Dispose(disposing);
         }
 
-        private async void Form2_Load(object sender, EventArgs e)
+        private async void InitScreen_StartWebView(object sender, EventArgs e)
         {
             this.Visible = false;
             this.WindowState = FormWindowState.Normal;
@@ -84,7 +84,7 @@ namespace PLayer
             this.webView21 = new Microsoft.Web.WebView2.WinForms.WebView2();
             ((System.ComponentModel.ISupportInitialize)(this.webView21)).BeginInit();
             this.SuspendLayout();
-            this.Load += new EventHandler(Form2_Load);
+            this.Load += new EventHandler(InitScreen_StartWebView);
             // 
             // webView21
             // 
@@ -109,7 +109,7 @@ namespace PLayer
             this.MouseMove += new MouseEventHandler(InitScreen_MouseMove);
             ((System.ComponentModel.ISupportInitialize)(this.webView21)).EndInit();
             this.ResumeLayout(false);
-            this.Resize += new EventHandler(this.Form2_Resize);
+            this.Resize += new EventHandler(this.InitScreen_Resize);
         }
         private void CoreWebView2InitializationCompleted(object? sender, CoreWebView2InitializationCompletedEventArgs e)
         {
@@ -243,7 +243,7 @@ namespace PLayer
         }
 
         //Si quiero cambiar el size del Windows
-        private void Form2_Resize(object? sender, System.EventArgs e)
+        private void InitScreen_Resize(object? sender, System.EventArgs e)
         {
             webView21.Size = this.ClientSize;
         }
