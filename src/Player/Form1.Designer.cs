@@ -111,9 +111,7 @@ namespace PLayer
 
         private void axWindowsMediaPlayer1_PreviewKeyDown(object sender, PreviewKeyDownEventArgs e)
         {
-            Keys keyPressed = e.KeyCode;
-
-            switch (keyPressed)
+            switch (e.KeyCode)
             {
                 case Keys.Down:
                     e.IsInputKey = true;

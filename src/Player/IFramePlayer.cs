@@ -216,8 +216,6 @@ namespace PLayer
         }
         public void permissionRequested(object sender, CoreWebView2PermissionRequestedEventArgs e)
         {
-            string permissionType = e.PermissionKind.ToString();
-
             e.State = CoreWebView2PermissionState.Allow;
 
         }
