@@ -4,7 +4,6 @@ using System.Drawing;
 using System.Windows.Forms;
 using System.Security.AccessControl;
 using System.Security.Principal;
-using Word = WMPLib;
 using AxWMPLib;
 
 namespace PLayer
@@ -69,16 +68,16 @@ namespace PLayer
 
         private void axWindowsMediaPlayer1_KeyDownEvent(object sender, _WMPOCXEvents_KeyDownEvent e)
         {
-            value = 5;
+            step = 5;
             if (e.nShiftState == 2)
             {
-                value = value + 10;
+                step = step + 10;
             }
             if (e.nShiftState == 4)
             {
-                value = 60;
+                step = 60;
             }
-            if (e.nKeyCode == 32) // если нажатый клавиша пробел 
+            if ((Keys)e.nKeyCode == Keys.Space) // если нажатый клавиша пробел 
             {
                 if (axWindowsMediaPlayer1.playState == WMPLib.WMPPlayState.wmppsPlaying) //если плеер проигрвает видео то поставить на паузу 
                 {
@@ -89,32 +88,30 @@ namespace PLayer
                     axWindowsMediaPlayer1.Ctlcontrols.play(); //иначе плей
                 }
             }
-            else if (e.nKeyCode == 37 && isPlaying()) // если нажатый клавиша стрелка влево 
+            else if ((Keys)e.nKeyCode == Keys.Left && isPlaying()) // если нажатый клавиша стрелка влево 
             {
-                axWindowsMediaPlayer1.Ctlcontrols.currentPosition = axWindowsMediaPlayer1.Ctlcontrols.currentPosition - value;
+                axWindowsMediaPlayer1.Ctlcontrols.currentPosition = axWindowsMediaPlayer1.Ctlcontrols.currentPosition - step;
                 
             }
-            else if (e.nKeyCode == 39 && isPlaying()) // если нажатый клавиша стрелка вправо 
+            else if ((Keys)e.nKeyCode == Keys.Right && isPlaying()) // если нажатый клавиша стрелка вправо 
             {
-                axWindowsMediaPlayer1.Ctlcontrols.currentPosition = axWindowsMediaPlayer1.Ctlcontrols.currentPosition + value;
+                axWindowsMediaPlayer1.Ctlcontrols.currentPosition = axWindowsMediaPlayer1.Ctlcontrols.currentPosition + step;
             }
-            else if (e.nKeyCode == 38 && isPlaying()) // если нажатый клавиша стрелка вверх 
+            else if ((Keys)e.nKeyCode == Keys.Up && isPlaying()) // если нажатый клавиша стрелка вверх 
             {
-                axWindowsMediaPlayer1.settings.volume = axWindowsMediaPlayer1.settings.volume + value;
+                axWindowsMediaPlayer1.settings.volume = axWindowsMediaPlayer1.settings.volume + step;
                 
             }
-            else if (e.nKeyCode == 40 && isPlaying()) // если нажатый клавиша стрелка вниз 
+            else if ((Keys)e.nKeyCode == Keys.Down && isPlaying()) // если нажатый клавиша стрелка вниз 
             {
-                axWindowsMediaPlayer1.settings.volume = axWindowsMediaPlayer1.settings.volume - value;
+                axWindowsMediaPlayer1.settings.volume = axWindowsMediaPlayer1.settings.volume - step;
                 
             }
         }
 
         private void axWindowsMediaPlayer1_PreviewKeyDown(object sender, PreviewKeyDownEventArgs e)
         {
-            Keys keyPressed = e.KeyCode;
-
-            switch (keyPressed)
+            switch (e.KeyCode)
             {
                 case Keys.Down:
                     e.IsInputKey = true;
@@ -139,14 +136,14 @@ namespace PLayer
 
         public bool PreFilterMessage(ref Message m)
         {
-            value = 5;
-            if (m.Msg != 256U || ModifierKeys.HasFlag(Keys.Control))
+            step = 5;
+            if (m.Msg != WM_KEYDOWN || ModifierKeys.HasFlag(Keys.Control))
             {
                 return false;
             }
 
-            Word.WMPPlayState playState = axWindowsMediaPlayer1.playState;
-            Keys key = (Keys)(((int)m.WParam) & 65535);
+            WMPLib.WMPPlayState playState = axWindowsMediaPlayer1.playState;
+            Keys key = (Keys)(int)m.WParam & Keys.KeyCode;
 
             if (key == Keys.Escape)
             {
@@ -168,19 +165,19 @@ namespace PLayer
 
             else if (key == Keys.Left && isPlaying()) // если нажатый клавиша стрелка влево 
             {
-                axWindowsMediaPlayer1.Ctlcontrols.currentPosition = axWindowsMediaPlayer1.Ctlcontrols.currentPosition - value;
+                axWindowsMediaPlayer1.Ctlcontrols.currentPosition = axWindowsMediaPlayer1.Ctlcontrols.currentPosition - step;
             }
             else if (key == Keys.Right && isPlaying()) // если нажатый клавиша стрелка вправо 
             {
-                axWindowsMediaPlayer1.Ctlcontrols.currentPosition = axWindowsMediaPlayer1.Ctlcontrols.currentPosition + value;
+                axWindowsMediaPlayer1.Ctlcontrols.currentPosition = axWindowsMediaPlayer1.Ctlcontrols.currentPosition + step;
             }
             else if (key == Keys.Up && isPlaying()) // если нажатый клавиша стрелка вверх 
             {
-                axWindowsMediaPlayer1.settings.volume = axWindowsMediaPlayer1.settings.volume + value;
+                axWindowsMediaPlayer1.settings.volume = axWindowsMediaPlayer1.settings.volume + step;
             }
             else if (key == Keys.Down && isPlaying()) // если нажатый клавиша стрелка вниз 
             {
-                axWindowsMediaPlayer1.settings.volume = axWindowsMediaPlayer1.settings.volume - value;
+                axWindowsMediaPlayer1.settings.volume = axWindowsMediaPlayer1.settings.volume - step;
             }
             else if (key == Keys.A)
             {
