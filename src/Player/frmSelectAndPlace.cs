@@ -182,7 +182,7 @@ namespace Player
                     Rectangle rect2 = new Rectangle(array2[i].X, array2[i].Y, array2[i].Width, array2[i].Height);
                     // The piece is cut before its source is blanked. In the reverse order it would
                     // copy white.
-                    Image image = bitmap.Clone(rect2, bitmap.PixelFormat);
+                    Image piece = bitmap.Clone(rect2, bitmap.PixelFormat);
                     using (Graphics graphics2 = Graphics.FromImage(bitmap))
                     {
                         PointF p = new PointF(array[i].X, array[i].Y);
@@ -191,7 +191,7 @@ namespace Player
                         {
                             graphics2.DrawImage(bitmap2, p2);
                         }
-                        graphics2.DrawImage(image, p);
+                        graphics2.DrawImage(piece, p);
                     }
                     listMove.Add(rect2);
                     listRecive.Add(array[i]);
@@ -214,15 +214,13 @@ namespace Player
             {
                 return;
             }
-            Rectangle[] array = listSource.ToArray();
-            foreach (Rectangle rectangle in array)
+            foreach (Rectangle rectangle in listSource.ToArray())
             {
                 // In "SingleInstance" mode a source whose piece has already moved cannot be picked
                 // again.
-                if (rectangle.Contains(new Point(e.X, e.Y)) && (!(dragType == "SingleInstance") || !listMove.Contains(rectangle)))
+                if (rectangle.Contains(new Point(e.X, e.Y)) && (dragType != "SingleInstance" || !listMove.Contains(rectangle)))
                 {
-                    Image image = pictureBox1.Image;
-                    Bitmap bitmap = new Bitmap(image);
+                    Bitmap bitmap = new Bitmap(pictureBox1.Image);
                     copyImage = bitmap.Clone(rectangle, bitmap.PixelFormat);
                     bitmap.Dispose();
                     oldRect = rectangle;
@@ -232,11 +230,10 @@ namespace Player
             }
             if (copyImage != null)
             {
-                RecInfo[] array2 = resources.ToArray();
-                foreach (RecInfo recInfo in array2)
+                foreach (RecInfo recInfo in resources.ToArray())
                 {
-                    Rectangle rectangle2 = new Rectangle(recInfo.Info.X, recInfo.Info.Y, recInfo.Info.Width, recInfo.Info.Height);
-                    if (rectangle2.Contains(new Point(e.X, e.Y)))
+                    Rectangle area = new Rectangle(recInfo.Info.X, recInfo.Info.Y, recInfo.Info.Width, recInfo.Info.Height);
+                    if (area.Contains(new Point(e.X, e.Y)))
                     {
                         currentGroup = recInfo.Group;
                         break;
@@ -245,36 +242,32 @@ namespace Player
             }
             if (copyImage == null)
             {
-                Rectangle[] array3 = listTarget.ToArray();
                 // lastIndex counts targets passed before the hit one, giving the slot in
                 // listAnswer to clear when this piece is taken back.
                 lastIndex = 0;
-                for (int j = 0; j < array3.Length; j++)
+                foreach (Rectangle target in listTarget.ToArray())
                 {
-                    Rectangle rectangle3 = array3[j];
-                    if (rectangle3.Contains(new Point(e.X, e.Y)))
+                    if (target.Contains(new Point(e.X, e.Y)))
                     {
                         // Only a target that holds a placed piece can be picked up. An empty
                         // target ends the search without a pick.
-                        if (!(dragType == "SingleInstance") || !listRecive.Contains(rectangle3))
+                        if (dragType != "SingleInstance" || !listRecive.Contains(target))
                         {
                             break;
                         }
-                        Image image2 = pictureBox1.Image;
-                        Bitmap bitmap2 = new Bitmap(image2);
-                        copyImage = bitmap2.Clone(rectangle3, bitmap2.PixelFormat);
-                        bitmap2.Dispose();
-                        oldRect = rectangle3;
+                        Bitmap bitmap = new Bitmap(pictureBox1.Image);
+                        copyImage = bitmap.Clone(target, bitmap.PixelFormat);
+                        bitmap.Dispose();
+                        oldRect = target;
                         lastPick = 2;
                         break;
                     }
                     lastIndex++;
                 }
-                RecInfo[] array4 = targets.ToArray();
-                foreach (RecInfo targetItem in array4)
+                foreach (RecInfo targetItem in targets.ToArray())
                 {
-                    Rectangle rectangle4 = new Rectangle(targetItem.Info.X, targetItem.Info.Y, targetItem.Info.Width, targetItem.Info.Height);
-                    if (rectangle4.Contains(new Point(e.X, e.Y)))
+                    Rectangle area = new Rectangle(targetItem.Info.X, targetItem.Info.Y, targetItem.Info.Width, targetItem.Info.Height);
+                    if (area.Contains(new Point(e.X, e.Y)))
                     {
                         currentGroup = targetItem.Group;
                         break;
@@ -299,29 +292,27 @@ namespace Player
             }
             if (e.Button == MouseButtons.Left)
             {
-                bool flag = false;
-                RecInfo[] array = resources.ToArray();
-                foreach (RecInfo recInfo in array)
+                bool overSource = false;
+                foreach (RecInfo recInfo in resources.ToArray())
                 {
-                    Rectangle rectangle = new Rectangle(recInfo.Info.X, recInfo.Info.Y, recInfo.Info.Width, recInfo.Info.Height);
-                    if (rectangle.Contains(new Point(e.X, e.Y)))
+                    Rectangle area = new Rectangle(recInfo.Info.X, recInfo.Info.Y, recInfo.Info.Width, recInfo.Info.Height);
+                    if (area.Contains(new Point(e.X, e.Y)))
                     {
                         canDrop = currentGroup == recInfo.Group;
-                        flag = true;
+                        overSource = true;
                         break;
                     }
                 }
-                if (flag)
+                if (overSource)
                 {
                     return;
                 }
-                RecInfo[] array2 = targets.ToArray();
-                foreach (RecInfo recInfo2 in array2)
+                foreach (RecInfo targetItem in targets.ToArray())
                 {
-                    Rectangle rectangle2 = new Rectangle(recInfo2.Info.X, recInfo2.Info.Y, recInfo2.Info.Width, recInfo2.Info.Height);
-                    if (rectangle2.Contains(new Point(e.X, e.Y)))
+                    Rectangle area = new Rectangle(targetItem.Info.X, targetItem.Info.Y, targetItem.Info.Width, targetItem.Info.Height);
+                    if (area.Contains(new Point(e.X, e.Y)))
                     {
-                        canDrop = currentGroup == recInfo2.Group;
+                        canDrop = currentGroup == targetItem.Group;
                         break;
                     }
                 }
@@ -346,9 +337,8 @@ namespace Player
             {
                 return;
             }
-            Image image = null;
-            Image image2 = pictureBox1.Image;
-            Bitmap bitmap = new Bitmap(image2);
+            Image dropped = null;
+            Bitmap bitmap = new Bitmap(pictureBox1.Image);
             // A drop over an area of another group changes nothing and leaves copyImage set.
             if (!canDrop)
             {
@@ -357,12 +347,11 @@ namespace Player
             }
             if (copyImage != null)
             {
-                Rectangle[] array = listSource.ToArray();
-                foreach (Rectangle rectangle in array)
+                foreach (Rectangle rectangle in listSource.ToArray())
                 {
                     // In "SingleInstance" mode a piece may return only to a source that was
                     // emptied and is not holding a returned piece.
-                    if (rectangle.Contains(new Point(e.X, e.Y)) && (!(dragType == "SingleInstance") || (!listRecive.Contains(rectangle) && listMove.Contains(rectangle))))
+                    if (rectangle.Contains(new Point(e.X, e.Y)) && (dragType != "SingleInstance" || (!listRecive.Contains(rectangle) && listMove.Contains(rectangle))))
                     {
                         Bitmap bitmap2 = new Bitmap(oldRect.Width, oldRect.Height);
                         using (Graphics graphics = Graphics.FromImage(bitmap2))
@@ -384,7 +373,7 @@ namespace Player
                             }
                             else if (lastPick == 2)
                             {
-                                graphics2.DrawImage(this.image, oldRect, oldRect, GraphicsUnit.Pixel);
+                                graphics2.DrawImage(image, oldRect, oldRect, GraphicsUnit.Pixel);
                             }
                             graphics2.DrawImage(image3, p);
                         }
@@ -396,11 +385,10 @@ namespace Player
                         // oldRect stops counting as filled.
                         if (lastPick == 2)
                         {
-                            new RectangleInfo();
                             listAnswer[lastIndex] = new RectangleInfo();
                             listRecive.Remove(oldRect);
                         }
-                        image = bitmap;
+                        dropped = bitmap;
                         break;
                     }
                 }
@@ -519,16 +507,16 @@ namespace Player
                                 }
                             }
                         }
-                        image = bitmap;
+                        dropped = bitmap;
                         break;
                     }
                     num++;
                 }
                 // The picture changes only when a drop landed somewhere. Otherwise the piece is
                 // simply dropped.
-                if (image != null)
+                if (dropped != null)
                 {
-                    pictureBox1.Image = image;
+                    pictureBox1.Image = dropped;
                 }
                 else
                 {
