@@ -392,17 +392,16 @@ namespace Player
                         break;
                     }
                 }
-                // num ends as the index of the target under the cursor and is used as its answer
-                // slot.
-                int num = 0;
-                Rectangle[] array2 = listTarget.ToArray();
-                foreach (Rectangle rectangle2 in array2)
+                // targetIndex ends as the index of the target under the cursor and is used as its
+                // answer slot.
+                int targetIndex = 0;
+                foreach (Rectangle target in listTarget.ToArray())
                 {
-                    if (rectangle2.Contains(new Point(e.X, e.Y)))
+                    if (target.Contains(new Point(e.X, e.Y)))
                     {
                         // A filled target is skipped in "SingleInstance" mode, so it cannot take a
                         // second piece.
-                        if (dragType == "SingleInstance" && listRecive.Contains(rectangle2))
+                        if (dragType == "SingleInstance" && listRecive.Contains(target))
                         {
                             continue;
                         }
@@ -416,7 +415,7 @@ namespace Player
                         Image image4 = bitmap.Clone(rect4, bitmap.PixelFormat);
                         using (Graphics graphics4 = Graphics.FromImage(bitmap))
                         {
-                            PointF p3 = new PointF(rectangle2.X, rectangle2.Y);
+                            PointF p3 = new PointF(target.X, target.Y);
                             PointF p4 = new PointF(oldRect.X, oldRect.Y);
                             graphics4.DrawImage(image4, p3);
                             if (dragType == "SingleInstance")
@@ -424,53 +423,53 @@ namespace Player
                                 graphics4.DrawImage(bitmap3, p4);
                             }
                         }
-                        listMove.Remove(rectangle2);
+                        listMove.Remove(target);
                         listRecive.Remove(oldRect);
                         listMove.Add(oldRect);
-                        listRecive.Add(rectangle2);
-                        RectangleInfo rectangleInfo = new RectangleInfo();
+                        listRecive.Add(target);
+                        RectangleInfo emptySlot = new RectangleInfo();
                         if (lastPick == 1)
                         {
-                            RectangleInfo rectangleInfo2 = new RectangleInfo();
-                            rectangleInfo2.X = oldRect.X;
-                            rectangleInfo2.Y = oldRect.Y;
-                            rectangleInfo2.Width = oldRect.Width;
-                            rectangleInfo2.Height = oldRect.Height;
+                            RectangleInfo placed = new RectangleInfo();
+                            placed.X = oldRect.X;
+                            placed.Y = oldRect.Y;
+                            placed.Width = oldRect.Width;
+                            placed.Height = oldRect.Height;
                             if (dragType == "SingleInstance")
                             {
-                                // Pads listAnswer with empty entries up to index num, then stores
-                                // the source rectangle there. For example, with 1 entry and num 3,
-                                // slots 1 and 2 become empty and slot 3 gets the piece.
-                                for (int j = 0; j < num + 1; j++)
+                                // Pads listAnswer with empty entries up to index targetIndex, then
+                                // stores the source rectangle there. For example, with 1 entry and
+                                // targetIndex 3, slots 1 and 2 become empty and slot 3 gets the piece.
+                                for (int j = 0; j < targetIndex + 1; j++)
                                 {
                                     if (listAnswer.Count < j + 1)
                                     {
                                         listAnswer.Add(new RectangleInfo());
-                                        if (j == num)
+                                        if (j == targetIndex)
                                         {
-                                            listAnswer[j] = rectangleInfo2;
+                                            listAnswer[j] = placed;
                                         }
                                     }
-                                    else if (j == num)
+                                    else if (j == targetIndex)
                                     {
-                                        listAnswer[j] = rectangleInfo2;
+                                        listAnswer[j] = placed;
                                     }
                                 }
                             }
                             else
                             {
                                 // Loops over at least the current list length, so existing slots
-                                // beyond num are kept.
-                                int num2 = ((listAnswer.Count > num + 1) ? listAnswer.Count : (num + 1));
-                                for (int k = 0; k < num2; k++)
+                                // beyond targetIndex are kept.
+                                int slotCount = listAnswer.Count > targetIndex + 1 ? listAnswer.Count : targetIndex + 1;
+                                for (int k = 0; k < slotCount; k++)
                                 {
                                     if (listAnswer.Count < k + 1)
                                     {
                                         listAnswer.Add(new RectangleInfo());
                                     }
-                                    if (k == num)
+                                    if (k == targetIndex)
                                     {
-                                        listAnswer[k] = rectangleInfo2;
+                                        listAnswer[k] = placed;
                                     }
                                 }
                             }
@@ -478,31 +477,31 @@ namespace Player
                         else
                         {
                             // Moving a piece between targets copies the answer of target lastIndex
-                            // into slot num, then empties slot lastIndex.
-                            RectangleInfo rectangleInfo3 = new RectangleInfo();
+                            // into slot targetIndex, then empties slot lastIndex.
+                            RectangleInfo moved = new RectangleInfo();
                             if (dragType == "SingleInstance")
                             {
-                                int num3 = ((listAnswer.Count > num + 1) ? listAnswer.Count : (num + 1));
-                                for (int l = 0; l < num3; l++)
+                                int slotCount = listAnswer.Count > targetIndex + 1 ? listAnswer.Count : targetIndex + 1;
+                                for (int l = 0; l < slotCount; l++)
                                 {
                                     if (listAnswer.Count < l + 1)
                                     {
                                         listAnswer.Add(new RectangleInfo());
                                     }
-                                    else if (rectangleInfo3.X == 0 && rectangleInfo3.Y == 0 && rectangleInfo3.Width == 0 && rectangleInfo3.Height == 0)
+                                    else if (moved.X == 0 && moved.Y == 0 && moved.Width == 0 && moved.Height == 0)
                                     {
-                                        rectangleInfo3.X = listAnswer[lastIndex].X;
-                                        rectangleInfo3.Y = listAnswer[lastIndex].Y;
-                                        rectangleInfo3.Width = listAnswer[lastIndex].Width;
-                                        rectangleInfo3.Height = listAnswer[lastIndex].Height;
+                                        moved.X = listAnswer[lastIndex].X;
+                                        moved.Y = listAnswer[lastIndex].Y;
+                                        moved.Width = listAnswer[lastIndex].Width;
+                                        moved.Height = listAnswer[lastIndex].Height;
                                     }
-                                    if (l == num)
+                                    if (l == targetIndex)
                                     {
-                                        listAnswer[l] = rectangleInfo3;
+                                        listAnswer[l] = moved;
                                     }
                                     if (l == lastIndex)
                                     {
-                                        listAnswer[l] = rectangleInfo;
+                                        listAnswer[l] = emptySlot;
                                     }
                                 }
                             }
@@ -510,7 +509,7 @@ namespace Player
                         dropped = bitmap;
                         break;
                     }
-                    num++;
+                    targetIndex++;
                 }
                 // The picture changes only when a drop landed somewhere. Otherwise the piece is
                 // simply dropped.
