@@ -182,7 +182,7 @@ namespace Player
                     Rectangle rect2 = new Rectangle(array2[i].X, array2[i].Y, array2[i].Width, array2[i].Height);
                     // The piece is cut before its source is blanked. In the reverse order it would
                     // copy white.
-                    Image image = bitmap.Clone(rect2, bitmap.PixelFormat);
+                    Image piece = bitmap.Clone(rect2, bitmap.PixelFormat);
                     using (Graphics graphics2 = Graphics.FromImage(bitmap))
                     {
                         PointF p = new PointF(array[i].X, array[i].Y);
@@ -191,7 +191,7 @@ namespace Player
                         {
                             graphics2.DrawImage(bitmap2, p2);
                         }
-                        graphics2.DrawImage(image, p);
+                        graphics2.DrawImage(piece, p);
                     }
                     listMove.Add(rect2);
                     listRecive.Add(array[i]);
@@ -214,15 +214,13 @@ namespace Player
             {
                 return;
             }
-            Rectangle[] array = listSource.ToArray();
-            foreach (Rectangle rectangle in array)
+            foreach (Rectangle rectangle in listSource.ToArray())
             {
                 // In "SingleInstance" mode a source whose piece has already moved cannot be picked
                 // again.
-                if (rectangle.Contains(new Point(e.X, e.Y)) && (!(dragType == "SingleInstance") || !listMove.Contains(rectangle)))
+                if (rectangle.Contains(new Point(e.X, e.Y)) && (dragType != "SingleInstance" || !listMove.Contains(rectangle)))
                 {
-                    Image image = pictureBox1.Image;
-                    Bitmap bitmap = new Bitmap(image);
+                    Bitmap bitmap = new Bitmap(pictureBox1.Image);
                     copyImage = bitmap.Clone(rectangle, bitmap.PixelFormat);
                     bitmap.Dispose();
                     oldRect = rectangle;
@@ -232,11 +230,10 @@ namespace Player
             }
             if (copyImage != null)
             {
-                RecInfo[] array2 = resources.ToArray();
-                foreach (RecInfo recInfo in array2)
+                foreach (RecInfo recInfo in resources.ToArray())
                 {
-                    Rectangle rectangle2 = new Rectangle(recInfo.Info.X, recInfo.Info.Y, recInfo.Info.Width, recInfo.Info.Height);
-                    if (rectangle2.Contains(new Point(e.X, e.Y)))
+                    Rectangle area = new Rectangle(recInfo.Info.X, recInfo.Info.Y, recInfo.Info.Width, recInfo.Info.Height);
+                    if (area.Contains(new Point(e.X, e.Y)))
                     {
                         currentGroup = recInfo.Group;
                         break;
@@ -245,36 +242,32 @@ namespace Player
             }
             if (copyImage == null)
             {
-                Rectangle[] array3 = listTarget.ToArray();
                 // lastIndex counts targets passed before the hit one, giving the slot in
                 // listAnswer to clear when this piece is taken back.
                 lastIndex = 0;
-                for (int j = 0; j < array3.Length; j++)
+                foreach (Rectangle target in listTarget.ToArray())
                 {
-                    Rectangle rectangle3 = array3[j];
-                    if (rectangle3.Contains(new Point(e.X, e.Y)))
+                    if (target.Contains(new Point(e.X, e.Y)))
                     {
                         // Only a target that holds a placed piece can be picked up. An empty
                         // target ends the search without a pick.
-                        if (!(dragType == "SingleInstance") || !listRecive.Contains(rectangle3))
+                        if (dragType != "SingleInstance" || !listRecive.Contains(target))
                         {
                             break;
                         }
-                        Image image2 = pictureBox1.Image;
-                        Bitmap bitmap2 = new Bitmap(image2);
-                        copyImage = bitmap2.Clone(rectangle3, bitmap2.PixelFormat);
-                        bitmap2.Dispose();
-                        oldRect = rectangle3;
+                        Bitmap bitmap = new Bitmap(pictureBox1.Image);
+                        copyImage = bitmap.Clone(target, bitmap.PixelFormat);
+                        bitmap.Dispose();
+                        oldRect = target;
                         lastPick = 2;
                         break;
                     }
                     lastIndex++;
                 }
-                RecInfo[] array4 = targets.ToArray();
-                foreach (RecInfo targetItem in array4)
+                foreach (RecInfo targetItem in targets.ToArray())
                 {
-                    Rectangle rectangle4 = new Rectangle(targetItem.Info.X, targetItem.Info.Y, targetItem.Info.Width, targetItem.Info.Height);
-                    if (rectangle4.Contains(new Point(e.X, e.Y)))
+                    Rectangle area = new Rectangle(targetItem.Info.X, targetItem.Info.Y, targetItem.Info.Width, targetItem.Info.Height);
+                    if (area.Contains(new Point(e.X, e.Y)))
                     {
                         currentGroup = targetItem.Group;
                         break;
@@ -299,29 +292,27 @@ namespace Player
             }
             if (e.Button == MouseButtons.Left)
             {
-                bool flag = false;
-                RecInfo[] array = resources.ToArray();
-                foreach (RecInfo recInfo in array)
+                bool overSource = false;
+                foreach (RecInfo recInfo in resources.ToArray())
                 {
-                    Rectangle rectangle = new Rectangle(recInfo.Info.X, recInfo.Info.Y, recInfo.Info.Width, recInfo.Info.Height);
-                    if (rectangle.Contains(new Point(e.X, e.Y)))
+                    Rectangle area = new Rectangle(recInfo.Info.X, recInfo.Info.Y, recInfo.Info.Width, recInfo.Info.Height);
+                    if (area.Contains(new Point(e.X, e.Y)))
                     {
                         canDrop = currentGroup == recInfo.Group;
-                        flag = true;
+                        overSource = true;
                         break;
                     }
                 }
-                if (flag)
+                if (overSource)
                 {
                     return;
                 }
-                RecInfo[] array2 = targets.ToArray();
-                foreach (RecInfo recInfo2 in array2)
+                foreach (RecInfo targetItem in targets.ToArray())
                 {
-                    Rectangle rectangle2 = new Rectangle(recInfo2.Info.X, recInfo2.Info.Y, recInfo2.Info.Width, recInfo2.Info.Height);
-                    if (rectangle2.Contains(new Point(e.X, e.Y)))
+                    Rectangle area = new Rectangle(targetItem.Info.X, targetItem.Info.Y, targetItem.Info.Width, targetItem.Info.Height);
+                    if (area.Contains(new Point(e.X, e.Y)))
                     {
-                        canDrop = currentGroup == recInfo2.Group;
+                        canDrop = currentGroup == targetItem.Group;
                         break;
                     }
                 }
@@ -346,9 +337,8 @@ namespace Player
             {
                 return;
             }
-            Image image = null;
-            Image image2 = pictureBox1.Image;
-            Bitmap bitmap = new Bitmap(image2);
+            Image dropped = null;
+            Bitmap bitmap = new Bitmap(pictureBox1.Image);
             // A drop over an area of another group changes nothing and leaves copyImage set.
             if (!canDrop)
             {
@@ -357,12 +347,11 @@ namespace Player
             }
             if (copyImage != null)
             {
-                Rectangle[] array = listSource.ToArray();
-                foreach (Rectangle rectangle in array)
+                foreach (Rectangle rectangle in listSource.ToArray())
                 {
                     // In "SingleInstance" mode a piece may return only to a source that was
                     // emptied and is not holding a returned piece.
-                    if (rectangle.Contains(new Point(e.X, e.Y)) && (!(dragType == "SingleInstance") || (!listRecive.Contains(rectangle) && listMove.Contains(rectangle))))
+                    if (rectangle.Contains(new Point(e.X, e.Y)) && (dragType != "SingleInstance" || (!listRecive.Contains(rectangle) && listMove.Contains(rectangle))))
                     {
                         Bitmap bitmap2 = new Bitmap(oldRect.Width, oldRect.Height);
                         using (Graphics graphics = Graphics.FromImage(bitmap2))
@@ -384,7 +373,7 @@ namespace Player
                             }
                             else if (lastPick == 2)
                             {
-                                graphics2.DrawImage(this.image, oldRect, oldRect, GraphicsUnit.Pixel);
+                                graphics2.DrawImage(image, oldRect, oldRect, GraphicsUnit.Pixel);
                             }
                             graphics2.DrawImage(image3, p);
                         }
@@ -396,25 +385,23 @@ namespace Player
                         // oldRect stops counting as filled.
                         if (lastPick == 2)
                         {
-                            new RectangleInfo();
                             listAnswer[lastIndex] = new RectangleInfo();
                             listRecive.Remove(oldRect);
                         }
-                        image = bitmap;
+                        dropped = bitmap;
                         break;
                     }
                 }
-                // num ends as the index of the target under the cursor and is used as its answer
-                // slot.
-                int num = 0;
-                Rectangle[] array2 = listTarget.ToArray();
-                foreach (Rectangle rectangle2 in array2)
+                // targetIndex ends as the index of the target under the cursor and is used as its
+                // answer slot.
+                int targetIndex = 0;
+                foreach (Rectangle target in listTarget.ToArray())
                 {
-                    if (rectangle2.Contains(new Point(e.X, e.Y)))
+                    if (target.Contains(new Point(e.X, e.Y)))
                     {
                         // A filled target is skipped in "SingleInstance" mode, so it cannot take a
                         // second piece.
-                        if (dragType == "SingleInstance" && listRecive.Contains(rectangle2))
+                        if (dragType == "SingleInstance" && listRecive.Contains(target))
                         {
                             continue;
                         }
@@ -428,7 +415,7 @@ namespace Player
                         Image image4 = bitmap.Clone(rect4, bitmap.PixelFormat);
                         using (Graphics graphics4 = Graphics.FromImage(bitmap))
                         {
-                            PointF p3 = new PointF(rectangle2.X, rectangle2.Y);
+                            PointF p3 = new PointF(target.X, target.Y);
                             PointF p4 = new PointF(oldRect.X, oldRect.Y);
                             graphics4.DrawImage(image4, p3);
                             if (dragType == "SingleInstance")
@@ -436,53 +423,53 @@ namespace Player
                                 graphics4.DrawImage(bitmap3, p4);
                             }
                         }
-                        listMove.Remove(rectangle2);
+                        listMove.Remove(target);
                         listRecive.Remove(oldRect);
                         listMove.Add(oldRect);
-                        listRecive.Add(rectangle2);
-                        RectangleInfo rectangleInfo = new RectangleInfo();
+                        listRecive.Add(target);
+                        RectangleInfo emptySlot = new RectangleInfo();
                         if (lastPick == 1)
                         {
-                            RectangleInfo rectangleInfo2 = new RectangleInfo();
-                            rectangleInfo2.X = oldRect.X;
-                            rectangleInfo2.Y = oldRect.Y;
-                            rectangleInfo2.Width = oldRect.Width;
-                            rectangleInfo2.Height = oldRect.Height;
+                            RectangleInfo placed = new RectangleInfo();
+                            placed.X = oldRect.X;
+                            placed.Y = oldRect.Y;
+                            placed.Width = oldRect.Width;
+                            placed.Height = oldRect.Height;
                             if (dragType == "SingleInstance")
                             {
-                                // Pads listAnswer with empty entries up to index num, then stores
-                                // the source rectangle there. For example, with 1 entry and num 3,
-                                // slots 1 and 2 become empty and slot 3 gets the piece.
-                                for (int j = 0; j < num + 1; j++)
+                                // Pads listAnswer with empty entries up to index targetIndex, then
+                                // stores the source rectangle there. For example, with 1 entry and
+                                // targetIndex 3, slots 1 and 2 become empty and slot 3 gets the piece.
+                                for (int j = 0; j < targetIndex + 1; j++)
                                 {
                                     if (listAnswer.Count < j + 1)
                                     {
                                         listAnswer.Add(new RectangleInfo());
-                                        if (j == num)
+                                        if (j == targetIndex)
                                         {
-                                            listAnswer[j] = rectangleInfo2;
+                                            listAnswer[j] = placed;
                                         }
                                     }
-                                    else if (j == num)
+                                    else if (j == targetIndex)
                                     {
-                                        listAnswer[j] = rectangleInfo2;
+                                        listAnswer[j] = placed;
                                     }
                                 }
                             }
                             else
                             {
                                 // Loops over at least the current list length, so existing slots
-                                // beyond num are kept.
-                                int num2 = ((listAnswer.Count > num + 1) ? listAnswer.Count : (num + 1));
-                                for (int k = 0; k < num2; k++)
+                                // beyond targetIndex are kept.
+                                int slotCount = listAnswer.Count > targetIndex + 1 ? listAnswer.Count : targetIndex + 1;
+                                for (int k = 0; k < slotCount; k++)
                                 {
                                     if (listAnswer.Count < k + 1)
                                     {
                                         listAnswer.Add(new RectangleInfo());
                                     }
-                                    if (k == num)
+                                    if (k == targetIndex)
                                     {
-                                        listAnswer[k] = rectangleInfo2;
+                                        listAnswer[k] = placed;
                                     }
                                 }
                             }
@@ -490,45 +477,45 @@ namespace Player
                         else
                         {
                             // Moving a piece between targets copies the answer of target lastIndex
-                            // into slot num, then empties slot lastIndex.
-                            RectangleInfo rectangleInfo3 = new RectangleInfo();
+                            // into slot targetIndex, then empties slot lastIndex.
+                            RectangleInfo moved = new RectangleInfo();
                             if (dragType == "SingleInstance")
                             {
-                                int num3 = ((listAnswer.Count > num + 1) ? listAnswer.Count : (num + 1));
-                                for (int l = 0; l < num3; l++)
+                                int slotCount = listAnswer.Count > targetIndex + 1 ? listAnswer.Count : targetIndex + 1;
+                                for (int l = 0; l < slotCount; l++)
                                 {
                                     if (listAnswer.Count < l + 1)
                                     {
                                         listAnswer.Add(new RectangleInfo());
                                     }
-                                    else if (rectangleInfo3.X == 0 && rectangleInfo3.Y == 0 && rectangleInfo3.Width == 0 && rectangleInfo3.Height == 0)
+                                    else if (moved.X == 0 && moved.Y == 0 && moved.Width == 0 && moved.Height == 0)
                                     {
-                                        rectangleInfo3.X = listAnswer[lastIndex].X;
-                                        rectangleInfo3.Y = listAnswer[lastIndex].Y;
-                                        rectangleInfo3.Width = listAnswer[lastIndex].Width;
-                                        rectangleInfo3.Height = listAnswer[lastIndex].Height;
+                                        moved.X = listAnswer[lastIndex].X;
+                                        moved.Y = listAnswer[lastIndex].Y;
+                                        moved.Width = listAnswer[lastIndex].Width;
+                                        moved.Height = listAnswer[lastIndex].Height;
                                     }
-                                    if (l == num)
+                                    if (l == targetIndex)
                                     {
-                                        listAnswer[l] = rectangleInfo3;
+                                        listAnswer[l] = moved;
                                     }
                                     if (l == lastIndex)
                                     {
-                                        listAnswer[l] = rectangleInfo;
+                                        listAnswer[l] = emptySlot;
                                     }
                                 }
                             }
                         }
-                        image = bitmap;
+                        dropped = bitmap;
                         break;
                     }
-                    num++;
+                    targetIndex++;
                 }
                 // The picture changes only when a drop landed somewhere. Otherwise the piece is
                 // simply dropped.
-                if (image != null)
+                if (dropped != null)
                 {
-                    pictureBox1.Image = image;
+                    pictureBox1.Image = dropped;
                 }
                 else
                 {
