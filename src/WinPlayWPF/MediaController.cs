@@ -19,7 +19,7 @@ namespace WinPlayWPF {
         private int mQueryString = -1;
         internal TcpListenerEx mTCPListener;
         private bool killTCPListener = false;
-        internal TcpClient mConnToGoogle = null;
+        internal TcpClient mConnToCloud = null;
         private Uri mCloudUri;
         private bool mPauseTCPServer = false;
         private bool mPauseHttpServer = false;
@@ -40,7 +40,7 @@ namespace WinPlayWPF {
         internal string _url;
         internal string _urlTCPServer;
         private const int _BUFFLEN = 1024 * 1024 * 32;
-        private string mUserAgent;
+        private string mPlayerUserAgent;
         private byte[] _decryptedBytes;
         private string mStrUserAgent;
         public MediaController( string url, int tcpPort ) {
@@ -258,7 +258,7 @@ namespace WinPlayWPF {
                 if (isSuccess) {
                     VideoData.TCPServerURL = _urlTCPServer + getCurrentQueryString();
                     mPauseTCPServer = false;
-                    mUserAgent = string.Empty;
+                    mPlayerUserAgent = string.Empty;
                 }
                 raiseMCEvent(isSuccess ? MCEventTypes.OPEN_URI_ENDED_SUCCESS : MCEventTypes.OPEN_URI_ENDED_FAIL, null);
             });
@@ -528,9 +528,9 @@ namespace WinPlayWPF {
                     catch {
                         break;
                     }
-                    bool isRequestXUA = context.Request.UserAgent.ToUpper().StartsWith("WINDOWS-MEDIA");
+                    bool isWindowsMediaRequest = context.Request.UserAgent.ToUpper().StartsWith("WINDOWS-MEDIA");
                     if (null == cookie) {
-                        if (!isRequestXUA) {
+                        if (!isWindowsMediaRequest) {
                             if (-1 == iCookie) {
                                 context.Response.SetCookie(new Cookie("x", Convert.ToString(iCookie = App.rand.Next(1000, 25000))));
                             }
@@ -554,7 +554,7 @@ namespace WinPlayWPF {
                             Response.StatusCode = 200;
                             Response.AddHeader("Cache-Control", "no-cache, must-revalidate;");
                             HttpListenerRequest Request = ctext.Request;
-                            if (isRequestXUA) {
+                            if (isWindowsMediaRequest) {
                                 App.WriteLog("UA-Windows-Media ends");
                                 Response.ContentLength64 = 0;
                                 Response.StatusCode = 200;
@@ -625,10 +625,10 @@ namespace WinPlayWPF {
                             TcpClient client = mTCPListener.EndAcceptTcpClient(asyncState);
                             if (!mPauseTCPServer) {
                                 ThreadPool.QueueUserWorkItem((p) => {
-                                    TcpClient connToGoogle;
+                                    TcpClient connToCloud;
                                     byte[] byContent = new byte[103 * 1024];
                                     try {
-                                        mConnToGoogle = connToGoogle = new TcpClient(mCloudUri.Host, 80);
+                                        mConnToCloud = connToCloud = new TcpClient(mCloudUri.Host, 80);
                                     }
                                     catch {
                                         client.Close();
@@ -636,7 +636,7 @@ namespace WinPlayWPF {
                                         raiseMCEvent(MCEventTypes.FATAL_ERROR_LINK_BROKEN, null);
                                         return;
                                     }
-                                    using (TcpClient client1 = connToGoogle) {
+                                    using (TcpClient client1 = connToCloud) {
                                         using (Stream ns = client.GetStream())
                                         using (Stream ns1 = client1.GetStream())
                                         using (Stream ns2 = client1.GetStream()) {
@@ -644,8 +644,8 @@ namespace WinPlayWPF {
                                             int i = ns.Read(buff, 0, buff.Length);
                                             if (i > 0) {
                                                 int iFrom, iTo;
-                                                byte[] ONWARDHEADER = getOnwardHeader(buff, i, out iFrom, out iTo);
-                                                ns1.Write(ONWARDHEADER, 0, ONWARDHEADER.Length);
+                                                byte[] onwardHeader = getOnwardHeader(buff, i, out iFrom, out iTo);
+                                                ns1.Write(onwardHeader, 0, onwardHeader.Length);
                                                 int iRead, iBytesToRead = byContent.Length, iTotalRead = 0;
                                                 try {
                                                     while (iBytesToRead > 0 && ((iRead = ns2.Read(byContent, iTotalRead, iBytesToRead)) > 0)) {
@@ -718,7 +718,7 @@ namespace WinPlayWPF {
             StringBuilder sbTemp = new StringBuilder();
             long iStart = 1024;
             contLength = 0;
-            bool iSecondCall206 = false;
+            bool isRangeNotSatisfiable = false;
             string strHTTP = "";
             int lastPos = 0;
             for (lastPos = 0; lastPos < length; lastPos++) {
@@ -727,11 +727,11 @@ namespace WinPlayWPF {
                     string temp = sbTemp.ToString();
                     sbTemp.Length = 0;
                     string x = temp.ToUpper();
-                    if (!iSecondCall206) {
+                    if (!isRangeNotSatisfiable) {
                         if (x.StartsWith("HTTP/")) {
                             if (!x.Contains(" 200 ") && !x.Contains(" 206 ")) {
                                 if (x.Contains(" 416 ")) {
-                                    iSecondCall206 = true;
+                                    isRangeNotSatisfiable = true;
                                 }
                                 else {
                                     dataLength = length;
@@ -824,7 +824,7 @@ namespace WinPlayWPF {
                 }
                 
             }
-            if (!iSecondCall206) {
+            if (!isRangeNotSatisfiable) {
                 if (iStart < (1024 * 101)) {
                     int div = (1024 * 101 - (int)iStart);
                     for (int i = 0; i < div; i++) {
@@ -902,10 +902,10 @@ namespace WinPlayWPF {
                         }
                     }
                     else if (x.StartsWith("USER-AGENT:")) {
-                        if (string.IsNullOrEmpty(mUserAgent)) {
-                            mUserAgent = x.Substring(11).Trim();
+                        if (string.IsNullOrEmpty(mPlayerUserAgent)) {
+                            mPlayerUserAgent = x.Substring(11).Trim();
                         }
-                        if (!x.Contains(mUserAgent)) {
+                        if (!x.Contains(mPlayerUserAgent)) {
                             mPauseTCPServer = true;
                             raiseMCEvent(MCEventTypes.FATAL_ERROR_MUST_QUIT, null);
                         }
@@ -939,7 +939,7 @@ namespace WinPlayWPF {
             return mStrUserAgent;
         }
 
-        private void SendResponseDec2017(HttpListenerResponse Response, int iStart, int iEnd) {
+        private void SendResponseToEnd(HttpListenerResponse Response, int iStart, int iEnd) {
             long iLength = iEnd - iStart + 1;
             Response.AddHeader("content-range", string.Format("bytes {0}-{1}/{2}", iStart, iEnd, VideoData.VideoLength));
             Response.SendChunked = true;
@@ -987,7 +987,7 @@ namespace WinPlayWPF {
             _listener.Close();
             killTCPListener = true;
             mTCPListener.Stop();
-            if (null != mConnToGoogle) { mConnToGoogle.Close(); }
+            if (null != mConnToCloud) { mConnToCloud.Close(); }
             mClientConnected.Close();
             SafeCloseFileStream();
         }
@@ -1002,7 +1002,7 @@ namespace WinPlayWPF {
 
         private void SendResponse(HttpListenerResponse Response, int iStart, int iEnd) {
             if (iEnd == (VideoData.VideoLength - 1)) {
-                SendResponseDec2017(Response, iStart, iEnd);
+                SendResponseToEnd(Response, iStart, iEnd);
                 return;
             }
             long iLength = iEnd - iStart + 1;
