@@ -329,7 +329,6 @@ namespace WinPlayWPF {
                 buffer = new byte[VideoData.PDFPages[iIndex + 1]];
             }
             catch {
-                buffer = null;
                 return null;
             }
 
@@ -379,9 +378,7 @@ namespace WinPlayWPF {
             buffer[5] = 10;
             buffer[6] = 26;
             buffer[7] = 10;
-            if (null!=buffer) {
-                CPDFPageData.AddPDFPage(new CPDFPageData { Index = iIndex, Page = buffer });
-            }
+            CPDFPageData.AddPDFPage(new CPDFPageData { Index = iIndex, Page = buffer });
             return buffer;
         }
         
@@ -495,7 +492,6 @@ namespace WinPlayWPF {
         }
 
         string CalculateMD5Hash(string input) {
-            // step 1, calculate MD5 hash from input
             using (MD5 md5 = MD5.Create()) {
                 byte[] inputBytes = System.Text.Encoding.ASCII.GetBytes(input);
                 byte[] hash = md5.ComputeHash(inputBytes);
@@ -950,9 +946,9 @@ namespace WinPlayWPF {
             // Requests are served at the same time, so each one reads through its own file stream
             // into its own buffer.
             using (FileStream fs = new FileStream(_fs.Name, FileMode.Open, FileAccess.Read, FileShare.Read)) {
-                byte[] buff = new byte[(int)Math.Min((long)_BUFFLEN, iLength)];
+                byte[] buff = new byte[(int)Math.Min(_BUFFLEN, iLength)];
                 fs.Seek(1024 + iStart, SeekOrigin.Begin);
-                int iRead = fs.Read(buff, 0, (int)Math.Min((long)_BUFFLEN, iLength));
+                int iRead = fs.Read(buff, 0, (int)Math.Min(_BUFFLEN, iLength));
                 if (iStart < (1024 * 100)) {
                     Array.Copy(_decryptedBytes, iStart, buff, 0, Math.Min((1024 * 100) - iStart, buff.Length));
                 }
@@ -965,7 +961,7 @@ namespace WinPlayWPF {
                     isWriteOk = false;
                 }
                 while (isWriteOk && ((iLength -= iRead) > 0) && 
-                    ((iRead = fs.Read(buff, 0, (int)Math.Min((long)_BUFFLEN, iLength))) > 0) &&
+                    ((iRead = fs.Read(buff, 0, (int)Math.Min(_BUFFLEN, iLength))) > 0) &&
                             (fs.Position <= (iEnd + 1024))) {
                     Response.OutputStream.Write(buff, 0, iRead);
                 }
@@ -1012,7 +1008,7 @@ namespace WinPlayWPF {
             // into its own buffer.
             FileStream fs = new FileStream(_fs.Name, FileMode.Open, FileAccess.Read, FileShare.Read);
             fs.Seek(1024 + temp, SeekOrigin.Begin);
-            buffSize = (int)Math.Min((long)_BUFFLEN, iLength);
+            buffSize = (int)Math.Min(_BUFFLEN, iLength);
             byte[] buff = new byte[buffSize];
             Response.AddHeader("content-range", string.Format("bytes {0}-{1}/{2}", iStart, iStart + buffSize - 1, VideoData.VideoLength));
             Response.ContentLength64 = buffSize;
