@@ -127,8 +127,6 @@ namespace WinPlayWPF
 
                 });
             }
-            string appDataFolderPath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), APPDATA_FOLDER_PRODUCERCOMPANY);
-            Directory.CreateDirectory(appDataFolderPath);
             
             StringBuilder sb = new StringBuilder();
             ManagementObjectSearcher searcher = new ManagementObjectSearcher("SELECT * FROM Win32_DiskDrive WHERE MediaType LIKE 'Fixed%'");
@@ -228,7 +226,7 @@ namespace WinPlayWPF
             bool bOK = false;
             try
             {
-                Mutex mutex = Mutex.OpenExisting("muVidPlay");
+                Mutex.OpenExisting("muVidPlay");
                 bOK = true;
             }
             catch (WaitHandleCannotBeOpenedException exn)
@@ -283,8 +281,8 @@ namespace WinPlayWPF
                 return null;
             });
 
-            string dbxkitfilepath = System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), "dbxkit.txt");
-            if (System.IO.File.Exists(dbxkitfilepath)) swDebug = new StreamWriter(dbxkitfilepath) { AutoFlush = true };
+            string debugLogPath = System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), "dbxkit.txt");
+            if (System.IO.File.Exists(debugLogPath)) swDebug = new StreamWriter(debugLogPath) { AutoFlush = true };
 
             WriteLog("VERSION DOTNET: " + Environment.Version);
 
