@@ -176,7 +176,7 @@ namespace WinPlayWPF
         /// </summary>
         public static void downloadAdBanners()
         {
-            List<CAdCampaignImageLinks> allLinks=new List<CAdCampaignImageLinks>();
+            List<CAdCampaignImageLinks> allLinks;
 
             using (var db = new LiteDatabase(_dbPath))
             {
