@@ -19,7 +19,7 @@ namespace WinPlayWPF {
         private int mQueryString = -1;
         internal TcpListenerEx mTCPListener;
         private bool killTCPListener = false;
-        internal TcpClient mConnToGoogle = null;
+        internal TcpClient mConnToCloud = null;
         private Uri mCloudUri;
         private bool mPauseTCPServer = false;
         private bool mPauseHttpServer = false;
@@ -40,7 +40,7 @@ namespace WinPlayWPF {
         internal string _url;
         internal string _urlTCPServer;
         private const int _BUFFLEN = 1024 * 1024 * 32;
-        private string mUserAgent;
+        private string mPlayerUserAgent;
         private byte[] _decryptedBytes;
         private string mStrUserAgent;
         public MediaController( string url, int tcpPort ) {
@@ -258,7 +258,7 @@ namespace WinPlayWPF {
                 if (isSuccess) {
                     VideoData.TCPServerURL = _urlTCPServer + getCurrentQueryString();
                     mPauseTCPServer = false;
-                    mUserAgent = string.Empty;
+                    mPlayerUserAgent = string.Empty;
                 }
                 raiseMCEvent(isSuccess ? MCEventTypes.OPEN_URI_ENDED_SUCCESS : MCEventTypes.OPEN_URI_ENDED_FAIL, null);
             });
@@ -329,7 +329,6 @@ namespace WinPlayWPF {
                 buffer = new byte[VideoData.PDFPages[iIndex + 1]];
             }
             catch {
-                buffer = null;
                 return null;
             }
 
@@ -379,9 +378,7 @@ namespace WinPlayWPF {
             buffer[5] = 10;
             buffer[6] = 26;
             buffer[7] = 10;
-            if (null!=buffer) {
-                CPDFPageData.AddPDFPage(new CPDFPageData { Index = iIndex, Page = buffer });
-            }
+            CPDFPageData.AddPDFPage(new CPDFPageData { Index = iIndex, Page = buffer });
             return buffer;
         }
         
@@ -495,7 +492,6 @@ namespace WinPlayWPF {
         }
 
         string CalculateMD5Hash(string input) {
-            // step 1, calculate MD5 hash from input
             using (MD5 md5 = MD5.Create()) {
                 byte[] inputBytes = System.Text.Encoding.ASCII.GetBytes(input);
                 byte[] hash = md5.ComputeHash(inputBytes);
@@ -528,9 +524,9 @@ namespace WinPlayWPF {
                     catch {
                         break;
                     }
-                    bool isRequestXUA = context.Request.UserAgent.ToUpper().StartsWith("WINDOWS-MEDIA");
+                    bool isWindowsMediaRequest = context.Request.UserAgent.ToUpper().StartsWith("WINDOWS-MEDIA");
                     if (null == cookie) {
-                        if (!isRequestXUA) {
+                        if (!isWindowsMediaRequest) {
                             if (-1 == iCookie) {
                                 context.Response.SetCookie(new Cookie("x", Convert.ToString(iCookie = App.rand.Next(1000, 25000))));
                             }
@@ -554,7 +550,7 @@ namespace WinPlayWPF {
                             Response.StatusCode = 200;
                             Response.AddHeader("Cache-Control", "no-cache, must-revalidate;");
                             HttpListenerRequest Request = ctext.Request;
-                            if (isRequestXUA) {
+                            if (isWindowsMediaRequest) {
                                 App.WriteLog("UA-Windows-Media ends");
                                 Response.ContentLength64 = 0;
                                 Response.StatusCode = 200;
@@ -625,10 +621,10 @@ namespace WinPlayWPF {
                             TcpClient client = mTCPListener.EndAcceptTcpClient(asyncState);
                             if (!mPauseTCPServer) {
                                 ThreadPool.QueueUserWorkItem((p) => {
-                                    TcpClient connToGoogle;
+                                    TcpClient connToCloud;
                                     byte[] byContent = new byte[103 * 1024];
                                     try {
-                                        mConnToGoogle = connToGoogle = new TcpClient(mCloudUri.Host, 80);
+                                        mConnToCloud = connToCloud = new TcpClient(mCloudUri.Host, 80);
                                     }
                                     catch {
                                         client.Close();
@@ -636,7 +632,7 @@ namespace WinPlayWPF {
                                         raiseMCEvent(MCEventTypes.FATAL_ERROR_LINK_BROKEN, null);
                                         return;
                                     }
-                                    using (TcpClient client1 = connToGoogle) {
+                                    using (TcpClient client1 = connToCloud) {
                                         using (Stream ns = client.GetStream())
                                         using (Stream ns1 = client1.GetStream())
                                         using (Stream ns2 = client1.GetStream()) {
@@ -644,8 +640,8 @@ namespace WinPlayWPF {
                                             int i = ns.Read(buff, 0, buff.Length);
                                             if (i > 0) {
                                                 int iFrom, iTo;
-                                                byte[] ONWARDHEADER = getOnwardHeader(buff, i, out iFrom, out iTo);
-                                                ns1.Write(ONWARDHEADER, 0, ONWARDHEADER.Length);
+                                                byte[] onwardHeader = getOnwardHeader(buff, i, out iFrom, out iTo);
+                                                ns1.Write(onwardHeader, 0, onwardHeader.Length);
                                                 int iRead, iBytesToRead = byContent.Length, iTotalRead = 0;
                                                 try {
                                                     while (iBytesToRead > 0 && ((iRead = ns2.Read(byContent, iTotalRead, iBytesToRead)) > 0)) {
@@ -718,7 +714,7 @@ namespace WinPlayWPF {
             StringBuilder sbTemp = new StringBuilder();
             long iStart = 1024;
             contLength = 0;
-            bool iSecondCall206 = false;
+            bool isRangeNotSatisfiable = false;
             string strHTTP = "";
             int lastPos = 0;
             for (lastPos = 0; lastPos < length; lastPos++) {
@@ -727,11 +723,11 @@ namespace WinPlayWPF {
                     string temp = sbTemp.ToString();
                     sbTemp.Length = 0;
                     string x = temp.ToUpper();
-                    if (!iSecondCall206) {
+                    if (!isRangeNotSatisfiable) {
                         if (x.StartsWith("HTTP/")) {
                             if (!x.Contains(" 200 ") && !x.Contains(" 206 ")) {
                                 if (x.Contains(" 416 ")) {
-                                    iSecondCall206 = true;
+                                    isRangeNotSatisfiable = true;
                                 }
                                 else {
                                     dataLength = length;
@@ -824,7 +820,7 @@ namespace WinPlayWPF {
                 }
                 
             }
-            if (!iSecondCall206) {
+            if (!isRangeNotSatisfiable) {
                 if (iStart < (1024 * 101)) {
                     int div = (1024 * 101 - (int)iStart);
                     for (int i = 0; i < div; i++) {
@@ -902,10 +898,10 @@ namespace WinPlayWPF {
                         }
                     }
                     else if (x.StartsWith("USER-AGENT:")) {
-                        if (string.IsNullOrEmpty(mUserAgent)) {
-                            mUserAgent = x.Substring(11).Trim();
+                        if (string.IsNullOrEmpty(mPlayerUserAgent)) {
+                            mPlayerUserAgent = x.Substring(11).Trim();
                         }
-                        if (!x.Contains(mUserAgent)) {
+                        if (!x.Contains(mPlayerUserAgent)) {
                             mPauseTCPServer = true;
                             raiseMCEvent(MCEventTypes.FATAL_ERROR_MUST_QUIT, null);
                         }
@@ -939,7 +935,7 @@ namespace WinPlayWPF {
             return mStrUserAgent;
         }
 
-        private void SendResponseDec2017(HttpListenerResponse Response, int iStart, int iEnd) {
+        private void SendResponseToEnd(HttpListenerResponse Response, int iStart, int iEnd) {
             long iLength = iEnd - iStart + 1;
             Response.AddHeader("content-range", string.Format("bytes {0}-{1}/{2}", iStart, iEnd, VideoData.VideoLength));
             Response.SendChunked = true;
@@ -950,9 +946,9 @@ namespace WinPlayWPF {
             // Requests are served at the same time, so each one reads through its own file stream
             // into its own buffer.
             using (FileStream fs = new FileStream(_fs.Name, FileMode.Open, FileAccess.Read, FileShare.Read)) {
-                byte[] buff = new byte[(int)Math.Min((long)_BUFFLEN, iLength)];
+                byte[] buff = new byte[(int)Math.Min(_BUFFLEN, iLength)];
                 fs.Seek(1024 + iStart, SeekOrigin.Begin);
-                int iRead = fs.Read(buff, 0, (int)Math.Min((long)_BUFFLEN, iLength));
+                int iRead = fs.Read(buff, 0, (int)Math.Min(_BUFFLEN, iLength));
                 if (iStart < (1024 * 100)) {
                     Array.Copy(_decryptedBytes, iStart, buff, 0, Math.Min((1024 * 100) - iStart, buff.Length));
                 }
@@ -965,7 +961,7 @@ namespace WinPlayWPF {
                     isWriteOk = false;
                 }
                 while (isWriteOk && ((iLength -= iRead) > 0) && 
-                    ((iRead = fs.Read(buff, 0, (int)Math.Min((long)_BUFFLEN, iLength))) > 0) &&
+                    ((iRead = fs.Read(buff, 0, (int)Math.Min(_BUFFLEN, iLength))) > 0) &&
                             (fs.Position <= (iEnd + 1024))) {
                     Response.OutputStream.Write(buff, 0, iRead);
                 }
@@ -987,7 +983,7 @@ namespace WinPlayWPF {
             _listener.Close();
             killTCPListener = true;
             mTCPListener.Stop();
-            if (null != mConnToGoogle) { mConnToGoogle.Close(); }
+            if (null != mConnToCloud) { mConnToCloud.Close(); }
             mClientConnected.Close();
             SafeCloseFileStream();
         }
@@ -1002,7 +998,7 @@ namespace WinPlayWPF {
 
         private void SendResponse(HttpListenerResponse Response, int iStart, int iEnd) {
             if (iEnd == (VideoData.VideoLength - 1)) {
-                SendResponseDec2017(Response, iStart, iEnd);
+                SendResponseToEnd(Response, iStart, iEnd);
                 return;
             }
             long iLength = iEnd - iStart + 1;
@@ -1012,7 +1008,7 @@ namespace WinPlayWPF {
             // into its own buffer.
             FileStream fs = new FileStream(_fs.Name, FileMode.Open, FileAccess.Read, FileShare.Read);
             fs.Seek(1024 + temp, SeekOrigin.Begin);
-            buffSize = (int)Math.Min((long)_BUFFLEN, iLength);
+            buffSize = (int)Math.Min(_BUFFLEN, iLength);
             byte[] buff = new byte[buffSize];
             Response.AddHeader("content-range", string.Format("bytes {0}-{1}/{2}", iStart, iStart + buffSize - 1, VideoData.VideoLength));
             Response.ContentLength64 = buffSize;
