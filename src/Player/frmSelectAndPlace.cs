@@ -158,43 +158,43 @@ namespace Player
             // whichever list is shorter.
             if (listAnswer != null && listAnswer.Count > 0 && listTarget.Count > 0)
             {
-                Rectangle[] array = listTarget.ToArray();
-                RectangleInfo[] array2 = listAnswer.ToArray();
+                Rectangle[] targetAreas = listTarget.ToArray();
+                RectangleInfo[] answers = listAnswer.ToArray();
                 Bitmap bitmap = new Bitmap(image);
-                for (int i = 0; i < array.Length; i++)
+                for (int i = 0; i < targetAreas.Length; i++)
                 {
-                    if (i >= array2.Length)
+                    if (i >= answers.Length)
                     {
                         break;
                     }
                     // Width or height of 1 or less marks an empty slot, such as the default
                     // RectangleInfo used as padding. No piece is drawn for it.
-                    if (array2[i].Width <= 1 || array2[i].Height <= 1)
+                    if (answers[i].Width <= 1 || answers[i].Height <= 1)
                     {
                         continue;
                     }
-                    Bitmap bitmap2 = new Bitmap(array2[i].Width, array2[i].Height);
-                    using (Graphics graphics = Graphics.FromImage(bitmap2))
+                    Bitmap blank = new Bitmap(answers[i].Width, answers[i].Height);
+                    using (Graphics graphics = Graphics.FromImage(blank))
                     {
-                        Rectangle rect = new Rectangle(0, 0, array2[i].Width, array2[i].Height);
+                        Rectangle rect = new Rectangle(0, 0, answers[i].Width, answers[i].Height);
                         graphics.FillRectangle(Brushes.White, rect);
                     }
-                    Rectangle rect2 = new Rectangle(array2[i].X, array2[i].Y, array2[i].Width, array2[i].Height);
+                    Rectangle source = new Rectangle(answers[i].X, answers[i].Y, answers[i].Width, answers[i].Height);
                     // The piece is cut before its source is blanked. In the reverse order it would
                     // copy white.
-                    Image piece = bitmap.Clone(rect2, bitmap.PixelFormat);
-                    using (Graphics graphics2 = Graphics.FromImage(bitmap))
+                    Image piece = bitmap.Clone(source, bitmap.PixelFormat);
+                    using (Graphics canvas = Graphics.FromImage(bitmap))
                     {
-                        PointF p = new PointF(array[i].X, array[i].Y);
-                        PointF p2 = new PointF(array2[i].X, array2[i].Y);
+                        PointF to = new PointF(targetAreas[i].X, targetAreas[i].Y);
+                        PointF from = new PointF(answers[i].X, answers[i].Y);
                         if (dragType == "SingleInstance")
                         {
-                            graphics2.DrawImage(bitmap2, p2);
+                            canvas.DrawImage(blank, from);
                         }
-                        graphics2.DrawImage(piece, p);
+                        canvas.DrawImage(piece, to);
                     }
-                    listMove.Add(rect2);
-                    listRecive.Add(array[i]);
+                    listMove.Add(source);
+                    listRecive.Add(targetAreas[i]);
                 }
                 // Replacing the Image raises another paint. canRun is already cleared below, so
                 // the replay does not repeat.
@@ -353,29 +353,28 @@ namespace Player
                     // emptied and is not holding a returned piece.
                     if (rectangle.Contains(new Point(e.X, e.Y)) && (dragType != "SingleInstance" || (!listRecive.Contains(rectangle) && listMove.Contains(rectangle))))
                     {
-                        Bitmap bitmap2 = new Bitmap(oldRect.Width, oldRect.Height);
-                        using (Graphics graphics = Graphics.FromImage(bitmap2))
+                        Bitmap blank = new Bitmap(oldRect.Width, oldRect.Height);
+                        using (Graphics graphics = Graphics.FromImage(blank))
                         {
                             Rectangle rect = new Rectangle(0, 0, oldRect.Width, oldRect.Height);
                             graphics.FillRectangle(Brushes.White, rect);
                         }
-                        Rectangle rect2 = new Rectangle(oldRect.X, oldRect.Y, oldRect.Width, oldRect.Height);
-                        Image image3 = bitmap.Clone(rect2, bitmap.PixelFormat);
-                        using (Graphics graphics2 = Graphics.FromImage(bitmap))
+                        Image piece = bitmap.Clone(oldRect, bitmap.PixelFormat);
+                        using (Graphics canvas = Graphics.FromImage(bitmap))
                         {
-                            PointF p = new PointF(rectangle.X, rectangle.Y);
-                            PointF p2 = new PointF(oldRect.X, oldRect.Y);
+                            PointF to = new PointF(rectangle.X, rectangle.Y);
+                            PointF from = new PointF(oldRect.X, oldRect.Y);
                             // A source left behind is filled white, and a target taken from shows
                             // its part of the original picture again.
                             if (dragType == "SingleInstance" && lastPick != 2)
                             {
-                                graphics2.DrawImage(bitmap2, p2);
+                                canvas.DrawImage(blank, from);
                             }
                             else if (lastPick == 2)
                             {
-                                graphics2.DrawImage(image, oldRect, oldRect, GraphicsUnit.Pixel);
+                                canvas.DrawImage(image, oldRect, oldRect, GraphicsUnit.Pixel);
                             }
-                            graphics2.DrawImage(image3, p);
+                            canvas.DrawImage(piece, to);
                         }
                         listMove.Remove(rectangle);
                         listRecive.Remove(oldRect);
@@ -405,22 +404,21 @@ namespace Player
                         {
                             continue;
                         }
-                        Bitmap bitmap3 = new Bitmap(oldRect.Width, oldRect.Height);
-                        using (Graphics graphics3 = Graphics.FromImage(bitmap3))
+                        Bitmap blank = new Bitmap(oldRect.Width, oldRect.Height);
+                        using (Graphics graphics = Graphics.FromImage(blank))
                         {
-                            Rectangle rect3 = new Rectangle(0, 0, oldRect.Width, oldRect.Height);
-                            graphics3.FillRectangle(Brushes.White, rect3);
+                            Rectangle rect = new Rectangle(0, 0, oldRect.Width, oldRect.Height);
+                            graphics.FillRectangle(Brushes.White, rect);
                         }
-                        Rectangle rect4 = new Rectangle(oldRect.X, oldRect.Y, oldRect.Width, oldRect.Height);
-                        Image image4 = bitmap.Clone(rect4, bitmap.PixelFormat);
-                        using (Graphics graphics4 = Graphics.FromImage(bitmap))
+                        Image piece = bitmap.Clone(oldRect, bitmap.PixelFormat);
+                        using (Graphics canvas = Graphics.FromImage(bitmap))
                         {
-                            PointF p3 = new PointF(target.X, target.Y);
-                            PointF p4 = new PointF(oldRect.X, oldRect.Y);
-                            graphics4.DrawImage(image4, p3);
+                            PointF to = new PointF(target.X, target.Y);
+                            PointF from = new PointF(oldRect.X, oldRect.Y);
+                            canvas.DrawImage(piece, to);
                             if (dragType == "SingleInstance")
                             {
-                                graphics4.DrawImage(bitmap3, p4);
+                                canvas.DrawImage(blank, from);
                             }
                         }
                         listMove.Remove(target);
