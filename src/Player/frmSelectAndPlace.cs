@@ -118,8 +118,7 @@ namespace Player
             {
                 foreach (RecInfo resource in resources)
                 {
-                    Rectangle item = new Rectangle(resource.Info.X, resource.Info.Y, resource.Info.Width, resource.Info.Height);
-                    listSource.Add(item);
+                    listSource.Add(new Rectangle(resource.Info.X, resource.Info.Y, resource.Info.Width, resource.Info.Height));
                 }
             }
             if (targets == null || targets.Count <= 0)
@@ -128,8 +127,7 @@ namespace Player
             }
             foreach (RecInfo target in targets)
             {
-                Rectangle item2 = new Rectangle(target.Info.X, target.Info.Y, target.Info.Width, target.Info.Height);
-                listTarget.Add(item2);
+                listTarget.Add(new Rectangle(target.Info.X, target.Info.Y, target.Info.Width, target.Info.Height));
             }
         }
 
